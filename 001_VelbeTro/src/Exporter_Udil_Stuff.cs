@@ -1,0 +1,256 @@
+using System;
+using System.Collections.Generic;
+using System.Runtime.Serialization;
+using selriLia;
+
+/** 
+ * a list of string values used by JL on list box
+ */
+[DataContract]
+public class UdilJournalItem
+{
+    [DataMember] public int hash;
+    [DataMember] public string val;
+    /// <summary>
+    /// Plain holder pair; the values are stored as given, with no check.
+    /// </summary>
+    public UdilJournalItem(int _hash, string _val)
+    {
+        hash = _hash;
+        val = _val;
+    }
+}
+
+/** 
+ * a list of UdilJournalItem. Journal is composed of a list of 
+ * UdilJournalList members
+ */
+[DataContract]
+public class UdilJournalList
+{
+    [DataMember] public int hash;
+    [DataMember] public List<UdilJournalItem> items;
+
+    public UdilJournalList(int _hash)
+    {
+        hash = _hash;
+        items = new List<UdilJournalItem>();
+    }
+
+    /// <summary>
+    /// Copies every item into new objects, so later edits to src never reach this list.
+    /// </summary>
+    public UdilJournalList(UdilJournalList src)
+    {
+        hash = src.hash;
+        items = new List<UdilJournalItem>();
+        // deep copy
+        foreach (UdilJournalItem ujt in src.items)
+        {
+            items.Add(new UdilJournalItem(ujt.hash, ujt.val));
+        }
+    }
+}
+
+public class UdilJournal
+{
+    public List<UdilJournalList> lists;
+    public UdilJournal()
+    {
+        lists = new List<UdilJournalList>();
+    }
+}
+
+
+////////////////////////////////////////////////////////////////////////////////
+public class TVar
+{
+    public UdilValType type;
+    public string name;
+    public string value;
+
+    private TVar() { type = UdilValType.VT_C; name = value = ""; }
+    public TVar(TVar src) { type = src.type; name = src.name; value = src.value; }
+    public TVar(UdilValType typ, string nam, string val) { type = typ; name = nam; value = val; }
+
+    /** 
+     * set value to val ('Set' case)
+     * @param val the string value 
+     * @retrun true on success
+     */
+    public bool Set(string val) { value = val; return true; }
+
+    /** 
+     * add value to val 
+     * @param val the string value 
+     * @retrun true on success
+     * Apply the addition between type and contents
+     */
+    public bool Add(string val)
+    {
+        // Add merges val into value according to type; it always returns true, even when nothing
+        // changed.
+        int i; double d;
+        string[] splits; bool already;
+
+        switch (type)
+        {
+            case UdilValType.VT_INT:
+                // This conversion sits outside the try, so a non-numeric current value throws to
+                // the caller; only a bad val is swallowed and leaves value unchanged.
+                i = Convert.ToInt32(value);
+                try
+                {
+                    i += Convert.ToInt32(val);
+                    value = i.ToString();
+                }
+                catch { }
+                break;
+            case UdilValType.VT_FLOAT:
+                // Both conversions here are unguarded, so a bad number in either string throws.
+                d = Convert.ToDouble(value);
+                d += Convert.ToDouble(val);
+                value = d.ToString();
+                break;
+            case UdilValType.VT_STRING:
+                // try to add only if not already present
+                splits = value.Split('|');
+                already = false;
+                foreach (string s in splits)
+                {
+                    if (s == val) { already = true; }
+                }
+                if (!already)
+                {
+                    // No leading separator when value is null or empty, so the first add yields
+                    // just val.
+                    if (!String.IsNullOrEmpty(value)) { value += '|'; }
+                    value += val;
+                }
+                break;
+        }
+        return true;
+    }
+
+
+    /// <summary>
+    /// Any tag other than NUM, FLOAT or STRING, including null, maps to VT_C.
+    /// </summary>
+    public static UdilValType Str2Typ(string t)
+    {
+        if (t == "NUM") { return UdilValType.VT_INT; }
+        if (t == "FLOAT") { return UdilValType.VT_FLOAT; }
+        if (t == "STRING") { return UdilValType.VT_STRING; }
+
+        return UdilValType.VT_C;
+    }
+
+}
+
+[DataContract]
+public class TSelCode
+{
+    [DataMember] public string code;
+    [DataMember] public int count;
+    [DataMember] public string desc;
+    [DataMember] public string discount;
+
+    public TSelCode(string s, int c)
+    {
+        code = s;
+        count = c;
+    }
+
+    public TSelCode(TSelCode src)
+    {
+        code = src.code;
+        count = src.count;
+        desc = src.desc;
+        discount = src.discount;
+    }
+}
+
+class GenDate
+{
+    public static string ToDay()
+    {
+        DateTime now = DateTime.Now;
+        // Yields yyyyMMdd, e.g. 5 March 2024 becomes "20240305"; callers convert this to an
+        // integer date.
+        string sdt = String.Format("{0:0000}{1:00}{2:00}", now.Year, now.Month, now.Day);
+        return sdt;
+    }
+    /** 
+     * Convert the long date to visual string
+     * @param dt num date long
+     * @return visual date string
+     */
+    public static string Date_S_V(long dt)
+    {
+        string sDate = dt.ToString();
+        // Shorter numbers cannot hold yyyyMMdd, so an empty string is returned instead of
+        // throwing.
+        if (sDate.Length < 8) { return ""; }
+        int year = Convert.ToInt32(sDate.Substring(0, 4));
+        int month = Convert.ToInt32(sDate.Substring(4, 2));
+        int day = Convert.ToInt32(sDate.Substring(6, 2));
+        return String.Format("{0:00}/{1:00}/{2:0000}", day, month, year);
+    }
+
+    /** 
+     * Convert the long date to visual date
+     * @param dt num date long
+     * @return dateTime object
+     */
+    public static DateTime Date_S_DT(long dt) { return Date_S_DT(dt.ToString()); }
+
+    /**
+    * Convert the date string to visual date
+    * @param s date string
+    * @return dateTime object
+    */
+    public static DateTime Date_S_DT(string s)
+    {
+        // Expects at least yyyyMMdd; a shorter string throws, and an invalid day or month makes
+        // the DateTime constructor throw.
+        int year = Convert.ToInt32(s.Substring(0, 4));
+        int month = Convert.ToInt32(s.Substring(4, 2));
+        int day = Convert.ToInt32(s.Substring(6, 2));
+        DateTime dt = new DateTime(year, month, day);
+        return dt;
+    }
+
+    /** 
+     * Convert the visual date to long date
+     * @param p date visual
+     * @return num date string
+     */
+    public static string Date_V_S(string p)
+    {
+        DateTime dt = new DateTime();
+        // Parsing uses the current culture, so the accepted visual format depends on the machine
+        // settings.
+        dt = Convert.ToDateTime(p);
+        string sdt = String.Format("{0:0000}{1:00}{2:00}", dt.Year, dt.Month, dt.Day);
+        return sdt;
+    }
+
+    /** 
+     * Get the current time
+     * @return string time (now)
+     */
+    public static string GetCurrTime()
+    {
+        DateTime now = DateTime.Now;
+        string time = String.Format("{0:00}:{1:00}:{2:00}", now.Hour, now.Minute, now.Second);
+        return time;
+    }
+
+    public static bool CheckDateVis(string p)
+    {
+        DateTime dt;
+        // Only checks that the text parses under the current culture; the parsed value is
+        // discarded.
+        return DateTime.TryParse(p, out dt);
+    }
+}

@@ -1,0 +1,13 @@
+namespace dalviVo
+{
+    /// <summary>
+    /// Integer property type for the field cblCoaId1.
+    /// </summary>
+    public class ElPlnPropCblCoaId1 : ElPropInt
+    {
+        public ElPlnPropCblCoaId1()
+        {
+        }
+
+    }
+}

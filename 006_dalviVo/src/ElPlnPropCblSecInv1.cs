@@ -1,0 +1,9 @@
+namespace dalviVo
+{
+    public class ElPlnPropCblSecInv1 : ElPropStr
+    {
+        public ElPlnPropCblSecInv1()
+        {
+        }
+    }
+}

@@ -1,0 +1,12 @@
+using System.Runtime.Serialization;
+
+
+namespace dalviVo.ICabling.Models;
+
+/// <summary>
+/// Concrete copper link type; listed in TypesList so it can be loaded as a root.
+/// </summary>
+[DataContract(IsReference = true)]
+public class CablingCopperMedia : CablingConnMedia
+{
+}

@@ -1,0 +1,8 @@
+namespace BmsExportModels.Enums;
+
+public enum BmsContractType
+{
+    Privato = 1,
+    Pubblico,
+    Internazionale
+}

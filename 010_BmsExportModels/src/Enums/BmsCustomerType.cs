@@ -1,0 +1,8 @@
+namespace BmsExportModels.Enums;
+
+public enum BmsCustomerType
+{
+    ClienteFinale = 1,
+    Installatore,
+    Consulente
+}

@@ -1,0 +1,7 @@
+namespace BmsExportModels.Enums;
+public enum BmsDissimilarityType
+{
+    None = 1,
+    Different,
+    ExcludedFromSupply
+}

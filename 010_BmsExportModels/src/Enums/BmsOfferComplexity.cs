@@ -1,0 +1,9 @@
+namespace BmsExportModels.Enums;
+
+public enum BmsOfferComplexity
+{
+    ImpiantoCivile = 1,
+    ImpiantoIndustrialeNavale,
+    ImpiantoFarmaceutico,
+    SupervisioniComplesse
+}

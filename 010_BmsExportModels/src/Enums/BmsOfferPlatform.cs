@@ -1,0 +1,6 @@
+namespace BmsExportModels.Enums;
+
+public enum BmsOfferPlatform
+{
+    EcoStruxure = 2,
+}

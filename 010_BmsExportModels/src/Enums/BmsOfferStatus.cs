@@ -1,0 +1,13 @@
+namespace BmsExportModels.Enums;
+
+public enum BmsOfferStatus
+{
+    InCorso = 1,
+    Consegnata,
+    Aggiudicata,
+    Persa,
+    Abbandonata,
+    Valida,
+    Incorporata,
+    Servizi,
+}

@@ -1,0 +1,8 @@
+namespace BmsExportModels.Enums;
+
+public enum BmsSalesProcess
+{
+    Transactional = 1,
+    Consultative,
+    Service
+}

@@ -1,0 +1,7 @@
+namespace BmsExportModels.Enums;
+
+public enum BmsSupplierType
+{
+    IG = 1,
+    OG
+}

@@ -1,0 +1,6 @@
+namespace BmsExportModels.Tree;
+
+public interface IOfferItem
+    : ITreeItem<IOfferItem> {
+    IOfferItem Parent { get; set; }
+}

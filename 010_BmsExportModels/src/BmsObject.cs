@@ -23,7 +23,7 @@ public abstract class BmsObject : IBmsObject
     /// </summary>
     public BmsObject()
     {
-        this.Children = new(this.children);
+        this.Children = this.children.AsReadOnly();
     }
 
     // The read-only wrapper is not serialized; rebuild it over the deserialized list.
@@ -32,7 +32,7 @@ public abstract class BmsObject : IBmsObject
     {
         // DataContract deserialization skips constructors, so without this call Children would be
         // null after import.
-        this.Children = new(this.children);
+        this.Children = this.children.AsReadOnly();
     }
 
 

@@ -10,7 +10,9 @@ public class RegistryTests
 
     static RegistryTests()
     {
-        var store = Path.Combine(Path.GetTempPath(), "alritixStartPage.Tests." + Guid.NewGuid().ToString("N"));
+        var store = Path.Combine(Path.GetTempPath(), "alritixStartPage.Tests");
+        if (Directory.Exists(store))
+            Directory.Delete(store, true);
         Directory.CreateDirectory(store);
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", store);
     }

@@ -192,7 +192,7 @@ namespace SchemaScannerClient
             var fileName = Path.GetFileName(filePath);
             // The whole file is read into memory, and it is held again inside the serialized
             // multipart bytes.
-            var fileBytes = await File.ReadAllBytesAsync(filePath, cancellationToken);
+            var fileBytes = await Task.Run(() => File.ReadAllBytes(filePath), cancellationToken);
             // Only .pdf, .png and .jpg are accepted, compared case-insensitively. ".jpeg" returns
             // null and is rejected.
             var mimeType = GetMimeType(fileName)
@@ -320,7 +320,7 @@ namespace SchemaScannerClient
                 await ThrowProxyErrorAsync(response, cancellationToken);
             }
 
-            return await response.Content.ReadAsStringAsync(cancellationToken);
+            return await response.Content.ReadAsStringAsync();
         }
 
         private static void ValidateFile(string filePath)
@@ -380,7 +380,7 @@ namespace SchemaScannerClient
         private static async Task<byte[]> SerializeContentAsync(HttpContent content, CancellationToken cancellationToken)
         {
             using var memoryStream = new MemoryStream();
-            await content.CopyToAsync(memoryStream, cancellationToken);
+            await content.CopyToAsync(memoryStream);
             return memoryStream.ToArray();
         }
 
@@ -394,7 +394,7 @@ namespace SchemaScannerClient
 
         private static async Task ThrowProxyErrorAsync(HttpResponseMessage response, CancellationToken cancellationToken)
         {
-            var content = await response.Content.ReadAsStringAsync(cancellationToken);
+            var content = await response.Content.ReadAsStringAsync();
             ProxyErrorResponse? error = null;
 
             if (!string.IsNullOrWhiteSpace(content))
@@ -414,8 +414,8 @@ namespace SchemaScannerClient
             // kept on the exception.
             throw new HttpRequestException(
                 error?.Error ?? $"Proxy request failed with status code {(int)response.StatusCode}.",
-                inner: null,
-                statusCode: response.StatusCode);
+                inner: null)
+            { Data = { ["StatusCode"] = response.StatusCode } };
         }
 
         private void RaiseUploadColmpleted(bool success, bool isCanceled, string? errorMessage, Exception? exception)

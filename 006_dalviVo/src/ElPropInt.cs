@@ -1,6 +1,5 @@
 namespace dalviVo;
 
-using VectSquadric;
 using System.Windows;
 using System.Runtime.Serialization;
 

@@ -7,7 +7,7 @@ namespace dalviVo
     /// set.
     /// </summary>
     [DataContract(IsReference = true)]
-    public abstract class ElPropStrMandatory : ElPropStr, IElPropValue<string>
+    public abstract class ElPropStrMandatory : ElPropStr, IElPropValue<string>, IElPropValue
     {
         protected override void CalcEnd(TCalcData cd)
         {

@@ -18,7 +18,7 @@ public record TeHvacActuator(string model,
                     int watt,   // Electrical power consumption
                     string xaml,
                     string dwg_sysambient,
-                    List<(int slot, string pn)> pelnoviaExportPNs,  // mapping PELNOVIA Slot number vs Export PN for PELNOVIA
+                    List<(int userVal, string partNumber)> pelnoviaExportPNs,  // mapping PELNOVIA Slot number vs Export PN for PELNOVIA
                     bool obsolete) : IHVACDeviceDbIO, IHVACPelnoviaExportPartNumber
 {
     /// <summary>

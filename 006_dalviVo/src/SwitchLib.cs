@@ -431,7 +431,12 @@ namespace dalviVo
         PAN_ROOMBOX = 55,
         PAN_SOCDC = 56,
         PAN_MRGDC = 57,
-        PAN_CANALIS = 58
+        PAN_CANALIS = 58,
+        // Objects that are not boards (notes and plant notes); they never join a group.
+        PNOTE_BEGIN = 100,
+        PNOTE_END = 149,
+        PNO_PHOTOVOLTAICPLANT = 150,
+        PNO_SCREENNOTE = 199
     }
 
     /// <summary>
@@ -466,5 +471,6 @@ namespace dalviVo
         CO2,
         VOC,
         Flow,
+        None,
     };
 }

@@ -1,4 +1,3 @@
-using dalviVo.Resources;
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;

@@ -1,6 +1,5 @@
 namespace dalviVo;
 
-using VectSquadric;
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;

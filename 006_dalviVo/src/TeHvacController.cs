@@ -185,7 +185,7 @@ namespace dalviVo;
     /// The list is stored by reference, so changes through this property or through the caller's
     /// list show up in every entry that shares it. A null list is kept as null.
     /// </summary>
-    public List<(int priority, string pelnoviaExportPN)> pelnoviaExportPNs { get ; init ; }
+    public List<(int userVal, string partNumber)> pelnoviaExportPNs { get ; init ; }
 
     /// <summary>
     /// Public mutable field, unlike the init-only properties. It is not set by the constructor, not

@@ -14,7 +14,7 @@ namespace dalviVo {
         string type1, string type2, string type3, string type4,
         int AIaA, int AIaB, int AIp, int DI, int AO, int DO, int PL, int busNodes,
         HvacBus busType, HvacUsage usage, string xaml, string dwg_sysambient, 
-        List<(int instnum, string partnumber)> pelnoviaExportPNs, bool obsolete
+        List<(int userVal, string partNumber)> pelnoviaExportPNs, bool obsolete
     ) : IHVACDeviceDbIO, IHVACPelnoviaExportPartNumber {
 
         /// <summary>

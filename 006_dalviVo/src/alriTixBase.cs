@@ -8,6 +8,10 @@ using alritixBase.ICablingDB;
 namespace dalviVo
 {
     #region Foundation types
+    /// <summary>
+    /// Common base of the project, board and column data objects.
+    /// </summary>
+    public interface IElObject { }
     #endregion
 
     #region Interfaces

@@ -433,7 +433,7 @@ namespace dalviVo
     /// </summary>
     public record TeHvacValve(
         string model, string desc, string descLong, string cadcode, string type, int ways, double Kv, double flowRateMin, double flowRateMax,
-        double dn, ValveConnection connection, HvacUsage usage, string xaml, string dwg_sysambient, List<(int mrb, string pn)> pelnoviaExportPNs, bool obsolete
+        double dn, ValveConnection connection, HvacUsage usage, string xaml, string dwg_sysambient, List<(int userVal, string partNumber)> pelnoviaExportPNs, bool obsolete
         ) : IHVACPelnoviaExportPartNumber;
 
     public class TtHvacValve : Dictionary<int, TeHvacValve> { }

@@ -183,11 +183,11 @@ namespace VelbeTro {
         if ((aCom.GetAttr("IQ_DO", aCom.Main(), out s)) && (s != String.Empty)) { canIquadro= true; break; }
       }
       if (open) {
-        aMain = canIquadro ? NodeImage.PLANT_NODE_OPEN_GREEN_iQ_STD : NodeImage.PLANT_NODE_OPEN_GREEN;
+        aMain = canIquadro ? NodeImage.PLANT_NODE_OPEN_GREEN_IQ : NodeImage.PLANT_NODE_OPEN_GREEN;
         aFree = NodeImage.PLANT_NODE_OPEN_YELLOW;
         aExec = NodeImage.PLANT_NODE_OPEN_RED;
       } else {
-        aMain = canIquadro ? NodeImage.PLANT_NODE_CLOSE_GREEN_iQ_STD : NodeImage.PLANT_NODE_CLOSE_GREEN;
+        aMain = canIquadro ? NodeImage.PLANT_NODE_CLOSE_GREEN_IQ : NodeImage.PLANT_NODE_CLOSE_GREEN;
         aFree = NodeImage.PLANT_NODE_CLOSE_YELLOW;
         aExec = NodeImage.PLANT_NODE_CLOSE_RED;
       }

@@ -73,16 +73,6 @@ namespace VelbeTro
     }
 
     [Flags]
-    public enum SarelMode
-    {
-        sarUseAI = 1,
-        sarUseMod = 2,
-        sarUseR19 = 4,
-        sarUseCube = 8,
-        sarUseDistr = 16
-    }
-
-    [Flags]
     public enum iqMonitors
     {
         /// <summary>

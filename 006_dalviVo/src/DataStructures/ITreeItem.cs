@@ -21,6 +21,8 @@ namespace dalviVo.DataStructures
         void ClearChildren();
     }
 
+    public interface ITreeItemView<T> : IItemView where T : ITreeItem<T> { }
+
     public interface ITreeItemTextView<T> : ITreeItemView<T> where T : ITreeItem<T>
     {
         string Text { get; set; }

@@ -6,6 +6,7 @@ using selriLia;
 /// </summary>
 public enum UdilValType
 {
+    VT_UNDEFINED = 0,
     VT_STRING = 1,
     VT_INT = 2,
     VT_FLOAT = 3
@@ -103,6 +104,16 @@ namespace VelbeTro
     };
 
     [Flags]
+    public enum SarelMode
+    {
+        sarUseAI = 1,
+        sarUseMod = 2,
+        sarUseR19 = 4,
+        sarUseCube = 8,
+        sarUseDistr = 16
+    }
+
+    [Flags]
     public enum iqMonitors
     {
         iqDevNone = 0,
@@ -144,6 +155,36 @@ namespace selriLia
         repCodCd5 = 1 << 22,
         repPlnCom = 1 << 23,
         repPlnVT = 1 << 24,
-        repPlnCd6 = 1 << 25
+        repPlnCd6 = 1 << 25,
+        // Plants and kits start with their report on, as they were imported.
+        rpImport = repOn,
+        // The sections an offer's projects print by default; offers print them all.
+        REP_FLAGS_OFFER = repOn | repOffCop | repOffSum,
+        REP_FLAGS_ALL = (1 << 26) - 1
+    }
+
+    /// <summary>
+    /// Kind of an offer project (MD_PLANT...) or of one of its plants (vs...).
+    /// </summary>
+    public enum NodeType
+    {
+        MD_PLANT,
+        BT_PLANT,
+        MDI_PLANT,
+        CSP_PLANT,
+        vsElectricPanel,
+        vsCanalisSystem,
+        vsBusBarSystem,
+        vsCanaline
+    }
+
+    /// <summary>
+    /// Sub type of an offer plant.
+    /// </summary>
+    public enum PlantType
+    {
+        SARELMOD,
+        LINEARBUS,
+        ptSarel
     }
 }

@@ -1,5 +1,4 @@
 using dalviVo.ICabling.Models.Properties;
-using dalviVo.Interfaces;
 using System.Runtime.Serialization;
 
 namespace dalviVo.ICabling.Models.Properties

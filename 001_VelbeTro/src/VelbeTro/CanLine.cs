@@ -2,7 +2,7 @@ using System.Runtime.Serialization;
 
 namespace VelbeTro
 {
-    [DataContract]
+    [DataContract(IsReference = true)]
     public class CanLine
     {
         [DataMember] public int In;

@@ -7,22 +7,24 @@ namespace VelbeTro {
   /// A component hangs under a plant, a kit (Folder) or another component. Its parent is typed
   /// object and checked at runtime.
   /// </summary>
+  [DataContract(IsReference = true)]
   public class Component : UdilParent {
-    public string         com_name {get;set;}   /* Nome componente */
-    public string         com_fam_step_code { get; set; }   /* Prodotto - step (Tabella COM_KIND) */
-    public DiscountMode   com_charge_type;      /* Tipo di ricarico extra */
-    public float          com_extra_charge;     /* Ricarico extra in % o assoluto */
-    public float          com_total_charge;     /* Ricarico totale calcolato */
-    public long           com_id;               /* Id componente */
+    [DataMember] public string com_reference { get; set; }
+    [DataMember] public string         com_name {get;set;}   /* Nome componente */
+    [DataMember] public string         com_fam_step_code { get; set; }   /* Prodotto - step (Tabella COM_KIND) */
+    [DataMember] public DiscountMode   com_charge_type;      /* Tipo di ricarico extra */
+    [DataMember] public float          com_extra_charge;     /* Ricarico extra in % o assoluto */
+    [DataMember] public float          com_total_charge;     /* Ricarico totale calcolato */
+    [DataMember] public long           com_id;               /* Id componente */
     /// <summary>
     /// Must be set before FullName, Erase, RemoveFromFQ or IsInFQ is called, since they dereference
     /// it.
     /// </summary>
-    public object         parent;
-    public List<Component>subComponents;      /* componenti allestimento */
-    public short com_w_type;
-    public short com_w_k;
-    public bool com_reserve;
+    [DataMember] public object         parent;
+    [DataMember] public List<Component>subComponents;      /* componenti allestimento */
+    [DataMember] public short com_w_type;
+    [DataMember] public short com_w_k;
+    [DataMember] public bool com_reserve;
     public Component() {
       this.com_w_k = 100;
       this.com_w_type = 1;

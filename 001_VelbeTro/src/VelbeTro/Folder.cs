@@ -5,16 +5,17 @@ namespace VelbeTro {
   /// <summary>
   /// A kit inside a plant. Its components get the kit as parent, which Component.Erase relies on.
   /// </summary>
+  [DataContract(IsReference = true)]
   public class Folder {
-    public string         fol_name;           /* Nome Folder */
-    public DiscountMode   fol_charge_type;    /* Tipo di ricarico extra */
-    public float          fol_extra_charge;   /* Ricarico extra in % o assoluto di tipo folder */
-    public float          fol_total_charge;   /* Ricarico totale di tipo folder=sconto + extra folder o assoluto */
-    public short          fol_open_node;      /* Nodo aperto o chiuso */
-    public RepFlag        fol_rep_flags;      /* Esportazione per report. */
-    public List<Component>components;         /* List of components */
-    public List<ItemCodeList> itemcodes;      /* Codici prodotto */
-    public List<UserCodeList> usercodes;      /* Codici utente */
+    [DataMember] public string         fol_name;           /* Nome Folder */
+    [DataMember] public DiscountMode   fol_charge_type;    /* Tipo di ricarico extra */
+    [DataMember] public float          fol_extra_charge;   /* Ricarico extra in % o assoluto di tipo folder */
+    [DataMember] public float          fol_total_charge;   /* Ricarico totale di tipo folder=sconto + extra folder o assoluto */
+    [DataMember] public short          fol_open_node;      /* Nodo aperto o chiuso */
+    [DataMember] public RepFlag        fol_rep_flags;      /* Esportazione per report. */
+    [DataMember] public List<Component>components;         /* List of components */
+    [DataMember] public List<ItemCodeList> itemcodes;      /* Codici prodotto */
+    [DataMember] public List<UserCodeList> usercodes;      /* Codici utente */
     public override string ToString() { return fol_name; }
     public Folder() {
       components = new List<Component>();

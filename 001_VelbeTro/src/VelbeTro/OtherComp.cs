@@ -2,13 +2,14 @@ namespace VelbeTro {
   /// <summary>
   /// Value-only fields, so the memberwise copy in Duplicate is a full copy.
   /// </summary>
+  [DataContract(IsReference = true)]
   public class OtherComp {
-    public string ocp_name;
-    public string ocp_mark;
-    public long ocp_w_diss;
-    public short ocp_w_type;
-    public short ocp_w_k;
-    public short ocp_frameId;
+    [DataMember] public string ocp_name;
+    [DataMember] public string ocp_mark;
+    [DataMember] public long ocp_w_diss;
+    [DataMember] public short ocp_w_type;
+    [DataMember] public short ocp_w_k;
+    [DataMember] public short ocp_frameId;
     public OtherComp() { }
     public OtherComp Duplicate() {
       return this.MemberwiseClone() as OtherComp;

@@ -3,14 +3,15 @@ using selriLia;
 
 namespace VelbeTro {
   /* Una Entry in un array di udil di un impianto o componente */
+  [DataContract(IsReference = true)]
   public class UdilEntry {
-    public long       ude_id;           /* Id univoco */
-    public string     ude_method_name;  /* Nome del metodo */
-    public long       ude_exec_date;    /* Data di esecuzione */
-    public string     history;          /* Le history del FrameQuadro. */
-    public List<TVar> vars;             /* Variabili del metodo */
-    public List<TSelCode> codes;        /* Codici da inserire nell'impianto */
-    public UdilJournal journal;
+    [DataMember] public long       ude_id;           /* Id univoco */
+    [DataMember] public string     ude_method_name;  /* Nome del metodo */
+    [DataMember] public long       ude_exec_date;    /* Data di esecuzione */
+    [DataMember] public string     history;          /* Le history del FrameQuadro. */
+    [DataMember] public List<TVar> vars;             /* Variabili del metodo */
+    [DataMember] public List<TSelCode> codes;        /* Codici da inserire nell'impianto */
+    [DataMember] public UdilJournal journal;
     public UdilEntry() { this.vars = new List<TVar>(); this.codes = new List<TSelCode>(); this.journal = new UdilJournal(); history = ""; }
     /// <summary>
     /// The copy gets fresh var and code lists. journal is not copied and stays null on the copy.

@@ -4,7 +4,7 @@ using selriLia; // for Enumerates Codes
 
 namespace VelbeTro
 {
-    [DataContract]
+    [DataContract(IsReference = true)]
     public class Discount
     {
         [DataMember]
@@ -152,9 +152,10 @@ namespace VelbeTro
         }
     }
 
+    [DataContract(IsReference = true)]
     public class UdilParent
     {
-        public List<UdilEntry> udils;
+        [DataMember] public List<UdilEntry> udils;
 
         public UdilParent() { udils = new List<UdilEntry>(); }
 

@@ -165,6 +165,8 @@ namespace dalviVo
 
 		// methods
 
+		public TCblSect()				{ sec = -1; }
+
 		public bool IsEmpty()			{ return sec == -1; }
 	}
 }

@@ -21,7 +21,7 @@ namespace dalviVo.DataStructures
         void ClearChildren();
     }
 
-    public interface ITreeItemView<T> : IItemView where T : ITreeItem<T> { }
+    public interface ITreeItemView<T> where T : ITreeItem<T> { }
 
     public interface ITreeItemTextView<T> : ITreeItemView<T> where T : ITreeItem<T>
     {

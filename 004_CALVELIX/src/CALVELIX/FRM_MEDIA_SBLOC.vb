@@ -685,7 +685,7 @@ errore:
         ProgressBar2.Value = ProgressBar2.Value + 1
         ' DoEvents lets a click on Annulla1 run during the insert loop. Once ANNULL is set, the
         ' next step closes CAD and ends the process.
-        Application.DoEvents()
+        System.Windows.Forms.Application.DoEvents()
 
         If ProgressBar2.Value = ProgressBar2.Maximum Then
             ProgressBar2.Visible = False

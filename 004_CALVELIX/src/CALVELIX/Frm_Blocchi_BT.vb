@@ -828,7 +828,7 @@ fine:
         ProgressBar2.Value = ProgressBar2.Value + 1
         ' DoEvents lets a click on Annulla run during the insert loop. That click sets ANNULL, and
         ' the next step closes the drawing unsaved, quits CAD, and End stops the process at once.
-        Application.DoEvents()
+        System.Windows.Forms.Application.DoEvents()
         If ProgressBar2.Value = ProgressBar2.Maximum Then
             ProgressBar2.Visible = False
         End If
@@ -1055,7 +1055,7 @@ fine:
 
             End If
             Me.Close()
-            Application.Exit()
+            System.Windows.Forms.Application.Exit()
 
         Else
             ' When Non_elaborare is set, only the flag is cleared and the form stays open.

@@ -246,7 +246,7 @@ Partial Friend Class frm_unifilare_bt
             End If
             Stampa_pdfreale_unifilare_bt_V2(objPdf, obj_sheet, delSht)
         End If
-        Application.DoEvents()
+        System.Windows.Forms.Application.DoEvents()
         Exit Sub
 
 ' Any error ends the run by setting Interrompi to 1.

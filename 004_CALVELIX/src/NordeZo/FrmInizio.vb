@@ -308,7 +308,7 @@ Partial Public Class FrmInizio
             Frm_BT.Disabilita_IntelliCAD3()
         End If
         Me.Close()
-        Application.Exit()
+        System.Windows.Forms.Application.Exit()
     End Sub
 
 #End Region
@@ -333,7 +333,7 @@ Partial Public Class FrmInizio
     Private Sub CmdPCP1_Click_Original(ByVal sender As System.Object, ByVal e As System.EventArgs)
 #Region "Declarations"
         Dim objTempFolder As New soltaRa.clTemporaryFolder()
-        Dim objPDFExport As New soltaRa.clPdf(Percorsofile, Application.ExecutablePath)
+        Dim objPDFExport As New soltaRa.clPdf(Percorsofile, System.Windows.Forms.Application.ExecutablePath)
         Dim objUtil As New soltaRa.clUtility
         Dim nomepdf1 As String = ""
 
@@ -450,7 +450,7 @@ Partial Public Class FrmInizio
                 ' after CAD is closed.
                 MsgBox(objUtil.GetResourceString("WriteError", New String() {NomefileSALVA}))
                 Call Disabilita_IntelliCAD111()
-                Application.Exit()
+                System.Windows.Forms.Application.Exit()
                 Exit Sub
             End If
             ' /WRITE PERMISSION CHECK
@@ -467,7 +467,7 @@ Partial Public Class FrmInizio
                     ObjIntellicad = New SeldeVia.Application
                     INTELLICAD_ATTIVO = True
                     Inizio_elaborazione = 1
-                    Application.DoEvents()
+                    System.Windows.Forms.Application.DoEvents()
 
                     soltaRa.clUtility.AddLogLine("CmdPCP1_Click - .bt 2", False)
 
@@ -476,7 +476,7 @@ Partial Public Class FrmInizio
                     soltaRa.clUtility.AddLogLine("CmdPCP1_Click - .bt 3", False)
 
                     Call Frm_BT.Premoelabora(objPDFExport)
-                    Application.DoEvents()
+                    System.Windows.Forms.Application.DoEvents()
                     Frm_BT.ProgressBarBT.Value = 0
                     Frm_BT.ProgressBarBT.Visible = False
                 Case ".mt"
@@ -486,7 +486,7 @@ Partial Public Class FrmInizio
                     ObjIntellicad = New SeldeVia.Application
                     INTELLICAD_ATTIVO = True
                     Inizio_elaborazione = 1
-                    Application.DoEvents()
+                    System.Windows.Forms.Application.DoEvents()
 
                     soltaRa.clUtility.AddLogLine("CmdPCP1_Click - .mt 2", False)
 
@@ -496,7 +496,7 @@ Partial Public Class FrmInizio
 
                     Call FRM_mt.Premoelabora(objPDFExport)
 
-                    Application.DoEvents()
+                    System.Windows.Forms.Application.DoEvents()
                     FRM_mt.ProgressBarMT.Value = 0
                     FRM_mt.ProgressBarMT.Visible = False
                 Case ".mi"
@@ -506,7 +506,7 @@ Partial Public Class FrmInizio
                     ObjIntellicad = New SeldeVia.Application
                     INTELLICAD_ATTIVO = True
                     Inizio_elaborazione = 1
-                    Application.DoEvents()
+                    System.Windows.Forms.Application.DoEvents()
 
                     soltaRa.clUtility.AddLogLine("CmdPCP1_Click - .mi 2", False)
 
@@ -515,7 +515,7 @@ Partial Public Class FrmInizio
                     soltaRa.clUtility.AddLogLine("CmdPCP1_Click - .mi 3", False)
 
                     Call FRM_centralini.Premoelabora(objPDFExport)
-                    Application.DoEvents()
+                    System.Windows.Forms.Application.DoEvents()
                     FRM_centralini.ProgressBarCent.Value = 0
                     FRM_centralini.ProgressBarCent.Visible = False
 
@@ -526,7 +526,7 @@ Partial Public Class FrmInizio
                     ObjIntellicad = New SeldeVia.Application
                     INTELLICAD_ATTIVO = True
                     Inizio_elaborazione = 1
-                    Application.DoEvents()
+                    System.Windows.Forms.Application.DoEvents()
 
                     soltaRa.clUtility.AddLogLine("CmdPCP1_Click - .mod 2", False)
 
@@ -535,7 +535,7 @@ Partial Public Class FrmInizio
                     soltaRa.clUtility.AddLogLine("CmdPCP1_Click - .mod 3", False)
 
                     Call Frm_mod.Premoelabora(objPDFExport)
-                    Application.DoEvents()
+                    System.Windows.Forms.Application.DoEvents()
                     Frm_mod.ProgressBarMod.Value = 0
                     Frm_mod.ProgressBarMod.Visible = False
             End Select
@@ -570,7 +570,7 @@ Partial Public Class FrmInizio
             ObjIntellicad.Dispose()
         End If
 
-        Application.Exit()
+        System.Windows.Forms.Application.Exit()
     End Sub
 
     Sub Calculate()
@@ -602,7 +602,7 @@ Partial Public Class FrmInizio
     ''' </summary>
     Private Sub Execute_DWGtoPDF()
         Dim objUtil As New soltaRa.clUtility
-        Dim objPDFExport As New soltaRa.clPdf(Percorsofile, Application.ExecutablePath)
+        Dim objPDFExport As New soltaRa.clPdf(Percorsofile, System.Windows.Forms.Application.ExecutablePath)
         Dim Creapdf As Boolean = True
         Dim unicopdf As Boolean
         Dim dwgFileNames As New List(Of String)
@@ -660,7 +660,7 @@ Partial Public Class FrmInizio
 
             ' Esce da IntelliCad
             Call Disabilita_IntelliCAD111()
-            Application.Exit()
+            System.Windows.Forms.Application.Exit()
         End If
     End Sub
 

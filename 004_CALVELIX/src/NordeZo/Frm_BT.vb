@@ -242,7 +242,7 @@ Partial Friend Class Frm_BT
                 ' When an emf line was split, the sign goes to each dwX entry it produced. The
                 ' index list is then emptied so a later SIGLA_DWG line does not reuse it.
                 If Me.LastValidDwgX.Count > 0 Then
-                    For Each val In Me.LastValidDwgX
+                    For Each val As Integer In Me.LastValidDwgX
                         lstAttributesX.Add(New clAttribute With {.IdDwg = val, .AttValue = Mid(LineaInput, (InStr(LineaInput, "=")) + 1), .AttName = "N.APP"})
                     Next
                     Me.LastValidDwgX = New List(Of Integer)

@@ -475,8 +475,8 @@ Friend Class Frm_mod
 		objSheetsMan.plotSheets_Callback(objPdf, showBoxes, AddressOf PCAD_SetWindowToPlot)
 
 		SetCrossPointerLayers(False)
-		Application.DoEvents()
-		Application.DoEvents()
+		System.Windows.Forms.Application.DoEvents()
+		System.Windows.Forms.Application.DoEvents()
 
 	End Sub
 
@@ -811,7 +811,7 @@ malfunzionamento1:
 				MsgBox(xxClStamp.GetResourceString("ErrorLog", Percorso_text1))
 			End If
 			Me.Close()
-			Application.Exit()
+			System.Windows.Forms.Application.Exit()
 		Else
 			Non_elaborare = 0
 		End If

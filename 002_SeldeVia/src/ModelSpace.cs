@@ -17,11 +17,11 @@ namespace SeldeVia
 
 
         /// <summary>
-        /// The returned wrapper is null here even though the line is stored in model space.
+        /// Returns a wrapper of the line stored in model space.
         /// </summary>
         public Line AddLine(Point start, Point end)
         {
-            Line Lne = null;
+            Line Lne = new Line();
 
             using (Transaction acTrans = objCAD.Database.TransactionManager.StartTransaction())
             {
@@ -38,7 +38,7 @@ namespace SeldeVia
                         // the entity is appended.
                         acLine.SetDatabaseDefaults(objCAD.Database);
 
-                        acBlkTblRec.AppendEntity(acLine);
+                        Lne.ObjectId = acBlkTblRec.AppendEntity(acLine);
                         // Points are set after AppendEntity; the entity is already owned by model
                         // space at this point.
                         acLine.StartPoint = strt;

@@ -79,7 +79,6 @@ namespace Teigha.DatabaseServices
         public ObjectId CurrentViewportTableRecordId { get; private set; }
         public ObjectId Clayer { get; set; }
         public DwgVersion OriginalFileVersion { get; internal set; } = DwgVersion.Current;
-        public string Filename { get; private set; } = "";
         public Point3d Extmin { get; private set; }
         public Point3d Extmax { get; private set; }
 
@@ -128,13 +127,11 @@ namespace Teigha.DatabaseServices
                 throw new Runtime.Exception(ErrorStatus.FileNotFound, fileName);
             AddDefaults();
             DrawingFile.Read(this, fileName);
-            Filename = fileName;
         }
 
         public void SaveAs(string fileName, DwgVersion version)
         {
             DrawingFile.Write(this, fileName, version);
-            Filename = fileName;
         }
 
         /// <summary>

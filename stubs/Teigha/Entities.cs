@@ -23,11 +23,9 @@ namespace Teigha.DatabaseServices
         internal ObjectId(DBObject target) { Target = target; }
 
         public static ObjectId Null => default(ObjectId);
-        public bool IsNull => Target == null;
         public bool IsValid => Target != null;
         public bool IsErased => Target != null && Target.IsErased;
         public RXClass ObjectClass => Target?.GetRXClass();
-        public Database Database => Target?.Database;
 
         public DBObject GetObject(OpenMode mode) => Open(false);
 
@@ -122,10 +120,16 @@ namespace Teigha.DatabaseServices
     {
         private string m_Layer;
 
+        /// <summary>An entity in a database can only go on a layer the layer table holds.</summary>
         public string Layer
         {
             get => m_Layer ?? "0";
-            set => m_Layer = value;
+            set
+            {
+                if (Database != null && !Database.Layers.Has(value))
+                    throw new Runtime.Exception(ErrorStatus.KeyNotFound, "No layer " + value);
+                m_Layer = value;
+            }
         }
 
         internal bool HasLayer => m_Layer != null;

@@ -21,10 +21,8 @@ namespace Teigha.GraphicsInterface
         public Polyline(Point3dCollection points, Vector3d normal, IntPtr baseSubEntMarker)
         {
             Points = points;
-            Normal = normal;
         }
 
         public Point3dCollection Points { get; set; }
-        public Vector3d Normal { get; }
     }
 }

@@ -6,7 +6,6 @@ using System.IO;
 using System.Linq;
 using System.Reflection.Emit;
 using System.Text;
-using Excel;
 using Microsoft.Win32;
 
 namespace soltaRa 

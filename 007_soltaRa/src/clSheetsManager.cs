@@ -90,7 +90,7 @@ namespace soltaRa
             p2.x = 865;
             p2.y = -23.5;
 
-            ss.Select(SeldeVia.SelectionSetType.icadSelectionSetCrossing, p1, p2);
+            ss.Select(SeldeVia.SelectionSetType.vicSelectionSetCrossingWindow, p1, p2);
 
             return found;
         }
@@ -121,7 +121,7 @@ namespace soltaRa
             {
                 ss = m_IcadApp.ActiveDocument.SelectionSets.Item("clSheetsManager");
             }
-            ss.Select(SeldeVia.SelectionSetType.icadSelectionSetCrossing, p1, p2);
+            ss.Select(SeldeVia.SelectionSetType.vicSelectionSetCrossingWindow, p1, p2);
             if (ss.Count > 0)
             {
                 found = true;
@@ -2058,8 +2058,9 @@ namespace soltaRa
         }
         /// <summary>
         /// Exports one PDF per non-empty sheet. First, each entity crossing a sheet is put on layer
-        /// "Sheet-i". Then, for each sheet, every such layer is frozen except the current one
-        /// before exporting, so each file shows one sheet.
+        /// "Sheet-i". Then, for each sheet, every such layer is frozen except the current one, and
+        /// fx sets the plot window to the sheet's plot area before exporting, so each file shows
+        /// one sheet.
         /// </summary>
         public void plotSheets_Callback(clPdf objPdf, bool isMono, CALLBACKSETWINPLOT fx)
         {
@@ -2088,7 +2089,7 @@ namespace soltaRa
 
                     ss.Clear();
                     ss = m_IcadApp.ActiveDocument.SelectionSets.Add("PDFPlot");
-                    ss.Select(SeldeVia.SelectionSetType.icadSelectionSetCrossing, p1, p2);
+                    ss.Select(SeldeVia.SelectionSetType.vicSelectionSetCrossingWindow, p1, p2);
 
                     if (ss.Count > 0)
                     {
@@ -2131,6 +2132,10 @@ namespace soltaRa
 
                     _currentSheetLayoutName = "Sheet-" + i.ToString();
                     m_IcadApp.ActiveDocument.Layers.Item(_currentSheetLayoutName).Freeze = false;
+
+                    p1 = m_IcadApp.Library.CreatePoint(_sheet.SheetPlotAreaP1[0], _sheet.SheetPlotAreaP1[1]);
+                    p2 = m_IcadApp.Library.CreatePoint(_sheet.SheetPlotAreaP2[0], _sheet.SheetPlotAreaP2[1]);
+                    fx(m_IcadApp, p1, p2);
 
                     if (isMono)
                     {

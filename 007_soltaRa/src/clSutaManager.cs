@@ -7,6 +7,7 @@ using System.Runtime.InteropServices;
 using System.Text;
 using System.Reflection;
 using SeldeVia;
+using Application = SeldeVia.Application;
 
 namespace soltaRa
 {

@@ -116,7 +116,7 @@ namespace soltaRa
             return rm.GetResourceString(resName, false);
         }
 
-        public string GetResourceString(string resName, string[] parms)
+        public string GetResourceString(string resName, params string[] parms)
         {
             if (rm == null)
                 rm = new clResourcesManager(System.Reflection.Assembly.GetEntryAssembly().Location);
@@ -235,7 +235,7 @@ namespace soltaRa
             aValues[1] = 1;  //DXF code group to filter
 
             //Select objects in the drawing using the filter
-            objSS.Select(SeldeVia.SelectionSetType.All, null, null, aType, aValues);
+            objSS.Select(SeldeVia.SelectionSetType.vicSelectionSetAll, null, null, aType, aValues);
 
             return objSS;
         }

@@ -100,10 +100,10 @@ namespace IxlaRen
 				IxvaRex.IxvaRex.CheckForSuperuser = false;
 
 			if ( q.appCode == "IPI" )
-				webBrowser1.Navigate("https://updates.example/content/imageIPI.gif");
+				webBrowser1.Navigate(IxvaRex.IxvaRex.SrvAddress + "content/imageIPI.gif");
 			else
 			if ( q.appCode == "EXI" )
-				webBrowser1.Navigate("https://updates.example/content/imageEXI.gif");
+				webBrowser1.Navigate(IxvaRex.IxvaRex.SrvAddress + "content/imageEXI.gif");
 
 			//Se l'app è EPB cerco le liste di prezzi installate e le invio per essere valutate dal server
 			try
@@ -583,6 +583,7 @@ namespace IxlaRen
 		{
 			Application.EnableVisualStyles();
 			Application.SetCompatibleTextRenderingDefault(false);
+			IxvaRex.IxvaRex.SrvAddress = Properties.Settings.Default.SrvAddress;
 			Application.Run(new Form1());
 		}
 	}

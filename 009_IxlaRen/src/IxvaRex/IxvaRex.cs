@@ -240,7 +240,7 @@ namespace IxvaRex
                         bool dirOk = PrepareTempDir();
                         // download updates
                         bool dlOk = dirOk ? await DownloadUpdates(uq.appCode, updateResp.updates) : false;
-                        checkResultCallback(dlOk ? CheckResult.UpdatesReady : CheckResult.DownloadError);
+                        checkResultCallback(dlOk ? CheckResult.UpdatesDownloaded : CheckResult.DownloadError);
                     }
                     else
                     {

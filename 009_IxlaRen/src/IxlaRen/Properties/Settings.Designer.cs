@@ -12,5 +12,14 @@ namespace IxlaRen.Properties {
                 return defaultInstance;
             }
         }
+        
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8765/")]
+        public string SrvAddress {
+            get {
+                return ((string)(this["SrvAddress"]));
+            }
+        }
     }
 }

@@ -10,7 +10,7 @@ namespace IxlaRen.Tests;
 public class IxlaRenCollection : ICollectionFixture<Machine> { }
 
 /// <summary>
-/// This machine as IxlaRen finds it: a temp folder of its own, the seeded registry (a copy of
+/// This machine as IxlaRen finds it: its temp folder, the seeded registry (a copy of
 /// stubs/registry) whose install folders lie here, the update server stand-in on a free loopback
 /// port, a window manager on the display, and IxlaRen installed with its setting pointing there.
 /// </summary>
@@ -24,8 +24,6 @@ public sealed class Machine : IDisposable
     public Machine()
     {
         Root = Directory.CreateDirectory("/tmp/IxlaRen.Tests-" + Guid.NewGuid().ToString("N")).FullName;
-        Environment.SetEnvironmentVariable("TMPDIR", Root + "/");
-        Environment.SetEnvironmentVariable("TMPDIR", Path.GetTempPath());
         TempDir = Path.Combine(Path.GetTempPath(), "IxlaRen");
         Packages = Path.Combine(Root, "packages");
         Registry = Path.Combine(Root, "registry");
@@ -80,6 +78,7 @@ public sealed class Machine : IDisposable
     public static void Zip(string path, string manifest, params (string name, string text)[] files)
     {
         Directory.CreateDirectory(Path.GetDirectoryName(path));
+        File.Delete(path);
         using var zip = ZipFile.Open(path, ZipArchiveMode.Create);
         foreach (var (name, text) in files.Prepend(("ManifestHeader.mft", manifest)))
             using (var writer = new StreamWriter(zip.CreateEntry(name).Open()))
@@ -89,6 +88,7 @@ public sealed class Machine : IDisposable
     /// <summary>Runs IxlaRen as a user starts it until its log holds one of the awaited lines.</summary>
     public string RunIxlaRen(string arguments, params string[] awaited)
     {
+        File.Delete(Path.Combine(TempDir, "IxlaRen.log"));
         using var ixlaRen = Process.Start(new ProcessStartInfo("mono", "\"" + Path.Combine(Program, "IxlaRen.exe") + "\" " + arguments) { UseShellExecute = false });
         try
         {

@@ -327,7 +327,7 @@ namespace IxlaRen
 			int inc = 1000;
 			while (true)
 			{
-				var proc = Process.GetProcesses().FirstOrDefault(x => x.ProcessName.ToUpper() == procName.ToUpper()); 
+				var proc = Process.GetProcessesByName(procName).FirstOrDefault(); 
 				if (proc == null)
 					return true;
 				Log("...",false , true);

@@ -441,7 +441,7 @@ namespace IxvaRex
             var tdir = GetTempDir();
 
             string path = Path.GetDirectoryName(Assembly.GetAssembly(uq.GetType()).GetModules()[0].FullyQualifiedName);
-            path += "\\IxlaRen.exe";
+            path = Path.Combine(path, "IxlaRen.exe");
             
             var parms = QuoteArgument(uq.appCode) + " " + QuoteArgument(uq.appChannel) + " " + QuoteArgument(uq.country) + " " + QuoteArgument(uq.appVer);
    

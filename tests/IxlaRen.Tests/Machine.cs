@@ -28,14 +28,12 @@ public sealed class Machine : IDisposable
         Packages = Path.Combine(Root, "packages");
         Registry = Path.Combine(Root, "registry");
         Program = Directory.CreateDirectory(Path.Combine(Root, "program")).FullName;
-        Environment.SetEnvironmentVariable("MONO_IOMAP", "all");
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Registry);
 
         var listener = new TcpListener(IPAddress.Loopback, 0);
         listener.Start();
         Address = "http://127.0.0.1:" + ((IPEndPoint)listener.LocalEndpoint).Port + "/";
         listener.Stop();
-        Directory.CreateDirectory(Packages);
         server = new UpdateServer.UpdateServer(Packages, new Uri(Address).Port);
         server.Start();
 

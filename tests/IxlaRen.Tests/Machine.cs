@@ -121,6 +121,7 @@ public sealed class Machine : IDisposable
         if (!windowManager.HasExited)
             windowManager.Kill();
         Directory.Delete(Root, true);
+        Directory.Delete(TempDir, true);
     }
 }
 

@@ -188,7 +188,7 @@ Friend Class FRM_MEDIA_SBLOC
         Else
             g_imposta_terzinoInvisibile = False
         End If
-        Dim objSheetsMan As New clSheetsManager(ObjIntellicad, FrmInizio.CreaGruppoSelezioneBlocchi, SheetManagerType.eSGR_LAYER, g_currentDwgIsSubProject, g_imposta_terzinoInvisibile)
+        Dim objSheetsMan As New clSheetsManager(ObjIntellicad, FrmInizio.CreaGruppoSelezioneBlocchi, SheetManagerType.Mtb, g_currentDwgIsSubProject, g_imposta_terzinoInvisibile)
         ' Empty sheets are removed and the rest are numbered only for project major version 5.
         ' Numbering carries on from g_dwgLastSheetNumber.
         If objUtility.getAlriTixMajorVersion(PercorsoPath) = 5 Then

@@ -692,7 +692,7 @@ Errore:
         ObjIntellicad.ActiveDocument.SetVariable("ATTDIA", 1)
 
         DoTitleAtt = True
-        Dim myShMana As New soltaRa.clSheetsManager(ObjIntellicad, FrmInizio.CreaGruppoSelezioneBlocchi, soltaRa.SheetManagerType.Obj_Tavola, g_currentDwgIsSubProject, DoTitleAtt, 0)
+        Dim myShMana As New soltaRa.clSheetsManager(ObjIntellicad, FrmInizio.CreaGruppoSelezioneBlocchi, soltaRa.SheetManagerType.Mtu, g_currentDwgIsSubProject, DoTitleAtt, 0)
         If Pino.getAlriTixMajorVersion(PercorsoPath) = 5 Then
             myShMana.eraseEmptySheets()
             myShMana.compactSheets()
@@ -961,7 +961,7 @@ Errore: 'CANCELLO LA RIGA
         Array.Copy(GroupCodes, filtroCodici, 2)
         Array.Copy(dataValues, filtroValori, 2)
 
-        sSet1.Select(SeldeVia.SelectionSetType.SeldeVia_SelectionSetType_Filter, Nothing, Nothing, filtroCodici, filtroValori)
+        sSet1.Select(SeldeVia.SelectionSetType.vicSelectionSetAll, Nothing, Nothing, filtroCodici, filtroValori)
         ' Exactly one such block is expected. Finding none or several stops processing.
         If sSet1.Count = 1 Then
             CreaSelezione = sSet1.Item(1)

@@ -289,7 +289,7 @@ Public Class Frm_ups
         Else
             g_isLastSheet = False
         End If
-        objSheetsMan = New soltaRa.clSheetsManager(ObjIntellicad, FrmInizio.CreaGruppoSelezioneBlocchi(), soltaRa.SheetManagerType.CADZEUS, g_currentDwgIsSubProject, g_isLastSheet, 0)
+        objSheetsMan = New soltaRa.clSheetsManager(ObjIntellicad, FrmInizio.CreaGruppoSelezioneBlocchi(), soltaRa.SheetManagerType.Ups, g_currentDwgIsSubProject, g_isLastSheet, 0)
 
         ' Sheets are numbered only for project major version 5. Numbering continues from the last
         ' number of the previous drawing, and the new last number is stored for the next one.

@@ -826,7 +826,7 @@ L0:
         selAtt = doc1.SelectionSets.Add("ATT_TAV")
         ' Fills selAtt once with all block inserts that carry attributes. Each cell later filters
         ' this set by position.
-        selAtt.Select(SeldeVia.SelectionSetType.itPickFirst, Nothing, Nothing, fType, fData)
+        selAtt.Select(SeldeVia.SelectionSetType.vicSelectionSetAll, Nothing, Nothing, fType, fData)
 
         '' selezione generica
         sel = doc1.SelectionSets.Add("selection")
@@ -876,7 +876,7 @@ L0:
             Do
                 lu.x = fu.x + Step_x1
                 sel.Clear()
-                sel.Select(SeldeVia.SelectionSetType.itCrossing, fu, lu)
+                sel.Select(SeldeVia.SelectionSetType.vicSelectionSetCrossingWindow, fu, lu)
                 If sel.Count > 0 Then
                     ' Every entity that touches the cell, even partly, gets the cell's number and
                     ' its lower-left corner.
@@ -914,7 +914,7 @@ L0:
                 Do
                     lu.x = fu.x + Step_x3
                     sel.Clear()
-                    sel.Select(SeldeVia.SelectionSetType.itCrossing, fu, lu)
+                    sel.Select(SeldeVia.SelectionSetType.vicSelectionSetCrossingWindow, fu, lu)
                     If sel.Count > 0 Then
                         xd(1) = k
                         xd(2) = fu
@@ -944,7 +944,7 @@ L0:
             Do
                 lu.x = fu.x + Step_x2
                 sel.Clear()
-                sel.Select(SeldeVia.SelectionSetType.itCrossing, fu, lu)
+                sel.Select(SeldeVia.SelectionSetType.vicSelectionSetCrossingWindow, fu, lu)
                 If sel.Count > 0 Then
                     xd(1) = k
                     xd(2) = fu

@@ -42,7 +42,7 @@ Partial Class frm_unifilare_bt
 
         Array.Copy(FilterData, FilterData2, 3)
 
-        selectionsetDoc.Select(SeldeVia.SelectionSetType.vicSelectionSetWindow, Nothing, Nothing, FilterType1, FilterData2)
+        selectionsetDoc.Select(SeldeVia.SelectionSetType.vicSelectionSetAll, Nothing, Nothing, FilterType1, FilterData2)
         ' Exactly one title block is accepted. None or several stops processing and logs the file.
         If selectionsetDoc.Count = 1 Then
             CreaSelezione = selectionsetDoc.Item(1)

@@ -413,9 +413,9 @@ Friend Class FRM_centralini
         End If
 
         If FrmInizio.CheckCarpAlt.Checked Then
-            SheetsType = SheetManagerType.InternalImage
+            SheetsType = SheetManagerType.MiAlt
         Else
-            SheetsType = SheetManagerType.ProgeMAXImage
+            SheetsType = SheetManagerType.Mi
         End If
 
         objSheetsMan = New clSheetsManager(ObjIntellicad, FrmInizio.CreaGruppoSelezioneBlocchi(), SheetsType, g_currentDwgIsSubProject, isLastDrawing, 0)
@@ -585,7 +585,7 @@ Friend Class FRM_centralini
         FilterData(1) = "TESTATA"
         FilterType(2) = 66
         FilterData(2) = 1
-        Set_SelBlocco.Select(SelectionSetType.Default, Nothing, Nothing, FilterType, FilterData)
+        Set_SelBlocco.Select(SelectionSetType.vicSelectionSetAll, Nothing, Nothing, FilterType, FilterData)
         If Set_SelBlocco.Count = 1 Then
             CreaSelezione_centr = Set_SelBlocco.Item(1)
         ElseIf Set_SelBlocco.Count = 0 Then

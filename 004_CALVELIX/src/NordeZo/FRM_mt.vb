@@ -192,9 +192,9 @@ Friend Class FRM_mt
         Dim objSheetsManagerType As SheetManagerType
 
         If FrmInizio.CheckCarpAlt.Checked Then
-            objSheetsManagerType = SheetManagerType.CarpAlt
+            objSheetsManagerType = SheetManagerType.MtAlt
         Else
-            objSheetsManagerType = SheetManagerType.NoCarp
+            objSheetsManagerType = SheetManagerType.Mt
         End If
 
         objSheetsMan = New clSheetsManager(ObjIntellicad, FrmInizio.CreaGruppoSelezioneBlocchi, objSheetsManagerType, g_currentDwgIsSubProject, IsLastSheet, 0)
@@ -340,7 +340,7 @@ Friend Class FRM_mt
         vToConvert(2) = 1
         ' Filter codes: 0 is the entity type INSERT, 8 the layer TESTATA, 66 with value 1 selects
         ' blocks with attributes. Exactly one match is required; none or several abort the run.
-        OsnapMode4.Select(SelectionSetType.selectionSetInput2, Nothing, Nothing, Vals, vToConvert)
+        OsnapMode4.Select(SelectionSetType.vicSelectionSetAll, Nothing, Nothing, Vals, vToConvert)
         'Ok ho un solo blocco con quel nome e proseguo
         If OsnapMode4.Count = 1 Then
             Return OsnapMode4.Item(1)

@@ -77,7 +77,7 @@ Partial Public Class FrmInizio
         j(1) = 1
         ' The two arrays are paired by index: i(k) is the group code and j(k) the value it must
         ' match. Both filters must hold.
-        _setpro.Select(SeldeVia.SelectionSetType.FilterSelect, Nothing, Nothing, i, j)
+        _setpro.Select(SeldeVia.SelectionSetType.vicSelectionSetAll, Nothing, Nothing, i, j)
         Return _setpro
     End Function
 

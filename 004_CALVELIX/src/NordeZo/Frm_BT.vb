@@ -627,9 +627,9 @@ Partial Friend Class Frm_BT
         End If
 
         If FrmInizio.CheckCarpAlt.Checked Then
-            intialFileNamePattern = SheetManagerType.sm_bt_3d
+            intialFileNamePattern = SheetManagerType.BtAlt
         Else
-            intialFileNamePattern = SheetManagerType.sm_bt
+            intialFileNamePattern = SheetManagerType.Bt
         End If
 
         clUtility.AddLogLine("elabora_dati - sheetsmanager...", False)

@@ -431,9 +431,9 @@ Friend Class Frm_mod
 
 		End If
 		If FrmInizio.CheckCarpAlt.Checked Then
-			newS = SheetManagerType.ALTERNATIVA
+			newS = SheetManagerType.ModAlt
 		Else
-			newS = SheetManagerType.STANDARD
+			newS = SheetManagerType.Mod
 		End If
 
 		Dim objSheetsMan As New clSheetsManager(ObjIntellicad, FrmInizio.CreaGruppoSelezioneBlocchi(), newS, g_currentDwgIsSubProject, BlockEditorFlag, 0)

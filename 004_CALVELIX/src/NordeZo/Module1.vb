@@ -561,7 +561,7 @@ L0:
                 ' Clearing first keeps hits from piling up across cells; the loop condition reads
                 ' only the last window's count.
                 ssetObjx.Clear()
-                ssetObjx.Select(SeldeVia.SelectionSetType.Window, p2, p3)
+                ssetObjx.Select(SeldeVia.SelectionSetType.vicSelectionSetInsideWindow, p2, p3)
                 If ssetObjx.Count > 0 Then
                     ' Every entity in one cell gets the same number, counted from 1 in scan order,
                     ' plus the cell's lower-left corner.
@@ -595,7 +595,7 @@ L0:
                 Do
                     p3.x = p2.x + QFrontXStep
                     ssetObjx.Clear()
-                    ssetObjx.Select(SeldeVia.SelectionSetType.Window, p2, p3)
+                    ssetObjx.Select(SeldeVia.SelectionSetType.vicSelectionSetInsideWindow, p2, p3)
                     If ssetObjx.Count > 0 Then
                         xCartDataVals(1) = conta
                         xCartDataVals(2) = p2
@@ -624,7 +624,7 @@ L0:
             Do
                 p3.x = p2.x + BlkXStep
                 ssetObjx.Clear()
-                ssetObjx.Select(SeldeVia.SelectionSetType.Window, p2, p3)
+                ssetObjx.Select(SeldeVia.SelectionSetType.vicSelectionSetInsideWindow, p2, p3)
                 If ssetObjx.Count > 0 Then
                     xCartDataVals(1) = conta
                     xCartDataVals(2) = p2

@@ -1,0 +1,81 @@
+Imports System.Reflection
+Imports Microsoft.VisualBasic.ApplicationServices
+
+' The converter keeps its state in modules and default instances: tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' The converter as its user starts it, in the test process. The program's folder is the test
+''' output, where the build puts the program with its data (EMF-DWG.csv, Zallanex_Converter.ini,
+''' Locale\, libwinapi.so); MONO_REGISTRY_PATH points at a copy of the seeded registry; the process's
+''' TEMP (obj/temp, set by the project) holds the Export folder, emptied for each test, and a new
+''' destination folder for each test, written to the ini as the one chosen last.
+''' </summary>
+Public MustInherit Class ConverterTest
+    Implements IDisposable
+
+    Protected Shared ReadOnly Program As String = AppDomain.CurrentDomain.BaseDirectory
+    Protected Shared ReadOnly Export As String = Path.GetTempPath() & "Export"
+    Protected ReadOnly Destination As String = Path.GetTempPath() & Guid.NewGuid().ToString("N")
+
+    Shared Sub New()
+        Dim registry = Path.GetTempPath() & "registry"
+        If Directory.Exists(registry) Then Directory.Delete(registry, True)
+        FileIO.FileSystem.CopyDirectory(Path.Combine(Program, "registry"), registry)
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", registry)
+        ' The test host is neither the entry assembly nor the caller that My.Application.Info and
+        ' soltaRa's resources take the program's folder and title from: both are given the program.
+        Dim converter = GetType(NordeZo.FrmInizio).Assembly
+        GetType(ApplicationBase).GetField("m_AssemblyInfo", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(My.Application, New AssemblyInfo(converter))
+        GetType(soltaRa.clUtility).GetField("rm", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing,
+            Activator.CreateInstance(GetType(soltaRa.clUtility).Assembly.GetType("soltaRa.clResourcesManager"), converter.Location))
+    End Sub
+
+    Protected Sub New()
+        If Directory.Exists(Export) Then Directory.Delete(Export, True)
+        Directory.CreateDirectory(Export)
+        Directory.CreateDirectory(Destination)
+        NordeZo.Read_Writeini.WriteINI("FileDati", "Percorso", Destination)
+    End Sub
+
+    ''' <summary>Opens the start form as the program does (My.Forms' default instance, shown).</summary>
+    Protected Shared Function Start() As NordeZo.FrmInizio
+        My.Forms.FrmInizio.Show()
+        Return My.Forms.FrmInizio
+    End Function
+
+    ''' <summary>Clicks a control as its user does: a link on its first link, anything else on itself.</summary>
+    Protected Shared Sub Click(control As Control)
+        Dim link = TryCast(control, LinkLabel)
+        control.GetType().GetMethod(If(link Is Nothing, "OnClick", "OnLinkClicked"), BindingFlags.NonPublic Or BindingFlags.Instance) _
+            .Invoke(control, {If(link Is Nothing, EventArgs.Empty, New LinkLabelLinkClickedEventArgs(link.Links(0)))})
+    End Sub
+
+    ''' <summary>
+    ''' Runs action while a timer answers each modal dialog it opens (message boxes, folder browsers)
+    ''' with answer, by default closing it. Returns what each showed: a message box's text, another
+    ''' dialog's caption.
+    ''' </summary>
+    Protected Shared Function WithDialogs(action As Action, Optional answer As Action(Of Form) = Nothing) As List(Of String)
+        Dim answered As New List(Of Form)
+        Using timer As New Timer With {.Interval = 100}
+            AddHandler timer.Tick,
+                Sub()
+                    For Each dialog In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal AndAlso Not answered.Contains(f)).ToList()
+                        answered.Add(dialog)
+                        If answer Is Nothing Then dialog.Close() Else answer(dialog)
+                    Next
+                End Sub
+            timer.Start()
+            action()
+        End Using
+        Return answered.Select(Function(f) If(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f), f.Text)).Cast(Of String).ToList()
+    End Function
+
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
+        My.Forms.FrmInizio = Nothing
+        ' Takes the quit that the program's Application.Exit posts, which would end the next test's dialogs.
+        Application.DoEvents()
+        Directory.Delete(Destination, True)
+    End Sub
+End Class

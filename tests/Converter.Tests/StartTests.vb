@@ -47,6 +47,15 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub WithoutADestinationTheDocumentsFolderIsTakenAndKept()
+        NordeZo.Read_Writeini.WriteINI("FileDati", "Percorso", "")
+        Dim documents = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
+
+        Assert.Equal(documents, Start().Text1.Text)
+        Assert.Equal(documents, NordeZo.Read_Writeini.ReadINI("FileDati", "Percorso"))
+    End Sub
+
+    <Fact>
     Public Sub DeleteRemovesTheSelectedFilesAndReloadsTheList()
         Export("a.bt", "b.mt", "c.mod")
         Dim form = Start()

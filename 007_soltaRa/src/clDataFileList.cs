@@ -41,7 +41,7 @@ namespace soltaRa
                         // Only opened dwg names get the folder prefix, so lookups for them must
                         // pass the full lower-cased path.
                         nome = additionalFolder.ToLower() + "\\" + nome;
-                        objcad.Documents.Open(nome);
+                        objcad.Documents.Open(additionalFolder + "\\" + lst.Items[i].ToString().Trim());
                         fileType = (SheetManagerType)(int)objcad.ActiveDocument.GetVariable("USERI5");
                         // Closing all documents after the read leaves no drawing active.
                         objcad.Documents.CloseAll();

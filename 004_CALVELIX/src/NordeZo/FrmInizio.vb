@@ -689,9 +689,9 @@ Partial Public Class FrmInizio
 
         ActiveSectionForm(objUtil, False)
         ListBoxDwgs.Items.Clear()
-        ' GetFiles throws if the folder in Text1 does not exist. A three-letter extension pattern
-        ' also matches longer extensions that start with it, such as .dwgx.
-        Dim myFiles As String() = System.IO.Directory.GetFiles(Me.Text1.Text, "*.dwg")
+        ' GetFiles throws if the folder in Text1 does not exist. The extension is compared in any
+        ' case, as the drawings are saved as .DWG.
+        Dim myFiles As String() = System.IO.Directory.GetFiles(Me.Text1.Text).Where(Function(f) System.IO.Path.GetExtension(f).ToLower() = ".dwg").ToArray()
         For Each dwgFile In myFiles
             ListBoxDwgs.Items.Add(System.IO.Path.GetFileName(dwgFile))
         Next

@@ -23,6 +23,16 @@ Public MustInherit Class ConverterTest
         If Directory.Exists(registry) Then Directory.Delete(registry, True)
         FileIO.FileSystem.CopyDirectory(Path.Combine(Program, "registry"), registry)
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", registry)
+        ' clPdf runs pdftk.exe from beside the running program (here the test host) or else from
+        ' CommonFilesDir's pelvoDex 6.1 API folder: the registry copy points CommonFilesDir at one holding it.
+        Dim common = Path.GetTempPath() & "common"
+        Directory.CreateDirectory(Path.Combine(common, "pelvoDex 6.1 API"))
+        For Each name In {"pdftk.exe", "pdftk.exe.config"}
+            File.Copy(Path.Combine(Program, name), Path.Combine(common, "pelvoDex 6.1 API", name), True)
+        Next
+        ' The emf names of the test blocks (tests/Converter.Tests/blocchi), read at start.
+        File.WriteAllLines(Path.Combine(Program, "EMF-DWG.csv"), {"ARRIVO.EMF;arrivo", "MCB.EMF;mcb"})
+        Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion").SetValue("CommonFilesDir", common)
         ' The test host is neither the entry assembly nor the caller that My.Application.Info and
         ' soltaRa's resources take the program's folder and title from: both are given the program.
         Dim converter = GetType(NordeZo.FrmInizio).Assembly
@@ -42,6 +52,13 @@ Public MustInherit Class ConverterTest
     Protected Shared Function Start() As NordeZo.FrmInizio
         My.Forms.FrmInizio.Show()
         Return My.Forms.FrmInizio
+    End Function
+
+    ''' <summary>Starts the program again after a run, whose Application.Exit posted a quit that the new form's dialogs would take.</summary>
+    Protected Shared Function Restart() As NordeZo.FrmInizio
+        My.Forms.FrmInizio = Nothing
+        Application.DoEvents()
+        Return Start()
     End Function
 
     ''' <summary>Clicks a control as its user does: a link on its first link, anything else on itself.</summary>
@@ -70,6 +87,35 @@ Public MustInherit Class ConverterTest
             action()
         End Using
         Return answered.Select(Function(f) If(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f), f.Text)).Cast(Of String).ToList()
+    End Function
+
+    ''' <summary>Writes an export file as the design program leaves it in the Export folder.</summary>
+    Protected Shared Sub WriteExport(name As String, ParamArray lines As String())
+        File.WriteAllLines(Path.Combine(Export, name), lines)
+    End Sub
+
+    ''' <summary>Selects every listed export file and runs them through CmdPCP1; returns the messages shown.</summary>
+    Protected Shared Function Convert(form As NordeZo.FrmInizio, Optional answer As Action(Of Form) = Nothing) As List(Of String)
+        For i = 0 To form.File1.Items.Count - 1
+            form.File1.SetSelected(i, True)
+        Next
+        Return WithDialogs(Sub() form.CmdPCP1.PerformClick(), answer)
+    End Function
+
+    ''' <summary>
+    ''' The block references of a drawing in the destination (the drawing stand-in's text format), each as
+    ''' "name x y" followed by its attributes as " TAG=value".
+    ''' </summary>
+    Protected Function Inserts(drawing As String) As List(Of String)
+        Dim found As New List(Of String)
+        For Each line In File.ReadAllLines(Path.Combine(Destination, drawing))
+            Using fields As New FileIO.TextFieldParser(New StringReader(line.Trim())) With {.HasFieldsEnclosedInQuotes = True, .Delimiters = {" "}}
+                Dim t = fields.ReadFields()
+                If t(0) = "INSERT" Then found.Add(String.Join(" ", t(2), t(3), t(4)))
+                If t(0) = "ATTRIB" AndAlso found.Count > 0 Then found(found.Count - 1) &= " " & t(6) & "=" & t(7)
+            End Using
+        Next
+        Return found
     End Function
 
     Public Overridable Sub Dispose() Implements IDisposable.Dispose

@@ -30,9 +30,9 @@ Public MustInherit Class ConverterTest
         For Each name In {"pdftk.exe", "pdftk.exe.config"}
             File.Copy(Path.Combine(Program, name), Path.Combine(common, "pelvoDex 6.1 API", name), True)
         Next
-        ' The emf names of the test blocks (tests/Converter.Tests/blocchi), read at start.
-        File.WriteAllLines(Path.Combine(Program, "EMF-DWG.csv"), {"ARRIVO.EMF;arrivo", "MCB.EMF;mcb"})
         Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion").SetValue("CommonFilesDir", common)
+        ' The emf names of the test blocks (tests/Converter.Tests/blocchi), and one of a block that is missing, read at start.
+        File.WriteAllLines(Path.Combine(Program, "EMF-DWG.csv"), {"ARRIVO.EMF;arrivo", "MCB.EMF;mcb", "NOSUCH.EMF;nosuch"})
         ' The test host is neither the entry assembly nor the caller that My.Application.Info and
         ' soltaRa's resources take the program's folder and title from: both are given the program.
         Dim converter = GetType(NordeZo.FrmInizio).Assembly

@@ -12,12 +12,19 @@ namespace SeldeVia
     /// <summary>
     /// The open documents of one Application; the last one opened is the active one, and its
     /// database is the shared odaOBJ.Instance.Database that the other SeldeVia classes work on.
+    /// Like a running CAD program, the Application has an empty drawing active when it starts and
+    /// when its last document closes; only CloseAll (its Quit) leaves none.
     /// </summary>
     public class Documents
     {
         private odaOBJ objCAD = odaOBJ.Instance;
         private List<Document> m_Documents = new List<Document>();
         private Document m_ActiveDocument;
+
+        public Documents()
+        {
+            Activate(Empty());
+        }
 
         internal Document ActiveDocument
         {
@@ -41,6 +48,7 @@ namespace SeldeVia
             {
                 Doc.Close(SaveChanges);
             }
+            Activate(null);
         }
 
         /// <summary>
@@ -51,8 +59,13 @@ namespace SeldeVia
             m_Documents.Remove(Doc);
             if (m_ActiveDocument == Doc)
             {
-                Activate(m_Documents.LastOrDefault());
+                Activate(m_Documents.LastOrDefault() ?? Empty());
             }
+        }
+
+        private Document Empty()
+        {
+            return new Document(this, new Database(true, true), "");
         }
 
         private void Activate(Document Doc)

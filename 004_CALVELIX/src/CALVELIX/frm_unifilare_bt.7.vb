@@ -483,6 +483,7 @@ Partial Class frm_unifilare_bt
         SIG4 = ""
         SIG5 = ""
         SIG6 = ""
+        Distribution = ""
 
         h = 0
         ' Index 0 is left untouched. The arrays need an upper bound of at least 300.
@@ -672,6 +673,23 @@ Partial Class frm_unifilare_bt
 
     Private Sub Txt1_TextChanged(sender As System.Object, e As System.EventArgs) Handles Txt1.TextChanged
 
+    End Sub
+
+    Public Sub New()
+        MyBase.New()
+        ' Indexes run 0 to 1000 and 0 to 60, as in the sibling forms: the attribute columns end
+        ' where valore and Etichetta do. The final list has one row per slot of FILEDWG.CSV, 0 to 6.
+        Righelista01 = 1000
+        Colonnelista01 = 60
+        Righelista0 = 6
+        Colonnelista0 = 60
+        Righelista02 = 1000
+        Colonnelista02 = 60
+        ReDim ListacolUNIBT(Righelista01, Colonnelista01)
+        ReDim ListacolfinaleUNIBT(Righelista0, Colonnelista0)
+        ReDim Listacolegamenti1(Righelista02, Colonnelista02)
+        ReDim LivelloUsato(6)
+        InitializeComponent()
     End Sub
 End Class
 End Namespace

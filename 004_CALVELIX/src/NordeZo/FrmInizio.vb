@@ -431,8 +431,8 @@ Partial Public Class FrmInizio
             NomefileSALVA = Text1.Text & "\" & Mid(nomefile_originale, InStrRev(nomefile_originale, "\") + 1) & ".DWG"
 
             ' The last three characters include the dot for two-letter extensions: "x.bt" gives
-            ' ".bt" but "x.mod" gives "mod", and the Case labels follow this. Other extensions
-            ' match no Case and produce no drawing.
+            ' ".bt" but "x.mod" gives "mod", and the Case labels follow this. CALVELIX's forms take
+            ' the other listed extensions.
             Dim estensione As String = Strings.Right(nomef, 3)
             g_dwgLastSheetNumber = 0
 
@@ -538,6 +538,36 @@ Partial Public Class FrmInizio
                     System.Windows.Forms.Application.DoEvents()
                     Frm_mod.ProgressBarMod.Value = 0
                     Frm_mod.ProgressBarMod.Visible = False
+                Case "elu", "soc", "elb", "mtb", "mtu", "ups", "roo"
+                    ObjIntellicad = New SeldeVia.Application
+                    ' CALVELIX's forms read the run's values from their own module.
+                    CALVELIX.Module1.ObjIntellicad = ObjIntellicad
+                    CALVELIX.Module1.INTELLICAD_ATTIVO = True
+                    CALVELIX.Module1.nomef = nomef
+                    CALVELIX.Module1.nomef1 = nomef1
+                    CALVELIX.Module1.NomefileSALVA = NomefileSALVA
+                    CALVELIX.Module1.Percorso_text1 = Percorso_text1
+                    CALVELIX.Module1.PercorsoPath = PercorsoPath
+                    CALVELIX.Module1.VERSIONE = VERSIONE
+                    CALVELIX.Module1.Fine_elaborazione = Fine_elaborazione
+                    CALVELIX.Module1.g_dwgLanguage = g_dwgLanguage
+                    CALVELIX.Module1.g_dwgCrossPointer = g_dwgCrossPointer
+                    CALVELIX.Module1.g_dwgLastSheetNumber = g_dwgLastSheetNumber
+                    CALVELIX.Module1.execute_par = execute_par
+                    ' frm_unifilare_bt draws the "soc" variant from subString.
+                    CALVELIX.Module1.subString = estensione.ToLower()
+                    Dim drawingForm As Object
+                    Select Case estensione.ToLower()
+                        Case "elb" : drawingForm = CALVELIX.Frm_Blocchi_BT
+                        Case "mtb" : drawingForm = CALVELIX.FRM_MEDIA_SBLOC
+                        Case "mtu" : drawingForm = CALVELIX.Frm_Media_Unif
+                        Case "ups" : drawingForm = CALVELIX.Frm_ups
+                        Case "roo" : drawingForm = CALVELIX.Frm_ROOMBOOX
+                        Case Else : drawingForm = CALVELIX.frm_unifilare_bt
+                    End Select
+                    drawingForm.Show()
+                    drawingForm.Premoelabora(objPDFExport)
+                    System.Windows.Forms.Application.DoEvents()
             End Select
 
             ' Per-file PDF: the temporary folder is emptied after each one, so the next PDF holds

@@ -324,11 +324,12 @@ L0:
 
         Dim filestring As String
         Dim filexx() As String
+        ' CALVELIX's file types head the list: it clears the list and creates the Export folder.
+        CALVELIX.Module1.Carico_file()
         Percorsofile = System.IO.Path.GetTempPath & "Export"
 
-        ' Directory.GetFiles throws when the Export folder is absent. A pattern with a
-        ' three-letter extension, such as "*.mod", also matches longer extensions that start with
-        ' it.
+        ' A pattern with a three-letter extension, such as "*.mod", also matches longer extensions
+        ' that start with it.
         filexx = Directory.GetFiles(Percorsofile, "*.bt")
 
         For Each filestring In filexx

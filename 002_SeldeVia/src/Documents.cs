@@ -12,8 +12,8 @@ namespace SeldeVia
     /// <summary>
     /// The open documents of one Application; the last one opened is the active one, and its
     /// database is the shared odaOBJ.Instance.Database that the other SeldeVia classes work on.
-    /// Like a running CAD program, the Application has an empty drawing active when it starts and
-    /// when its last document closes; only CloseAll (its Quit) leaves none.
+    /// Like a running CAD program, the Application always has a drawing active: an empty one when
+    /// it starts and when its documents are closed.
     /// </summary>
     public class Documents
     {
@@ -48,7 +48,6 @@ namespace SeldeVia
             {
                 Doc.Close(SaveChanges);
             }
-            Activate(null);
         }
 
         /// <summary>

@@ -111,16 +111,16 @@ Public Class CalvelixFormsTests
     End Sub
 
     <Fact>
-    Public Sub AnnullaDuringARunClosesTheDrawingUnsavedAndStopsTheRun()
+    Public Sub AnnullaDuringARunClosesTheFormAndTheDrawingBeforeItsCircuits()
         Dim drawing = My.Forms.frm_unifilare_bt
-        ' The user cancels as soon as the drawing form shows, while its blocks are being inserted.
+        ' The user cancels as soon as the drawing form shows, while its first blocks go in.
         AddHandler drawing.Shown, Sub() drawing.BeginInvoke(New Action(AddressOf drawing.Annulla.PerformClick))
 
-        Assert.Empty(Convert(Switchboard("board.elu", "Luci=1.5")))
+        Convert(Switchboard("board.elu", "Luci=1.5"))
 
         Assert.True(CALVELIX.Module1.ANNULL)
         Assert.True(drawing.IsDisposed)
-        Assert.Equal(0, New FileInfo(Path.Combine(Destination, "board.DWG")).Length)
+        Assert.DoesNotContain(Inserts("board"), Function(insert) insert.StartsWith("imt ") OrElse insert.StartsWith("att_"))
         Assert.False(File.Exists(Path.Combine(Destination, "board.pdf")))
     End Sub
 

@@ -159,7 +159,7 @@ public class DocumentTests : DrawingTest
     }
 
     [Fact]
-    public void OpenMakesTheDocumentActiveAndClosingFallsBackToTheOneBefore()
+    public void OpenMakesTheDocumentActiveAndClosingFallsBackToTheOneBeforeOrAnEmptyDrawing()
     {
         Document first = OpenSheet();
         Document second = App.Documents.Open(WriteFile("motor.dwg", Motor));
@@ -170,7 +170,8 @@ public class DocumentTests : DrawingTest
         Assert.Same(first, App.ActiveDocument);
         Assert.Equal(4, first.Layers.Count);
         App.Quit();
-        Assert.Null(App.ActiveDocument);
+        Assert.Equal(new List<string> { "0" }, App.ActiveDocument.Layers.GetList());
+        Assert.Equal(0, App.ActiveDocument.ModelSpace.Count);
         Assert.Throws<Teigha.Runtime.Exception>(() => App.Documents.Open(Path.Combine(Dir, "missing.dwg")));
     }
 }

@@ -431,8 +431,8 @@ Partial Public Class FrmInizio
             NomefileSALVA = Text1.Text & "\" & Mid(nomefile_originale, InStrRev(nomefile_originale, "\") + 1) & ".DWG"
 
             ' The last three characters include the dot for two-letter extensions: "x.bt" gives
-            ' ".bt" but "x.mod" gives "mod", and the Case labels follow this. CALVELIX's forms take
-            ' the other listed extensions.
+            ' ".bt" but "x.mod" gives "mod", and the Case labels follow this, CALVELIX's forms'
+            ' extensions included. An extension without a Case produces no drawing.
             Dim estensione As String = Strings.Right(nomef, 3)
             g_dwgLastSheetNumber = 0
 

@@ -6,11 +6,11 @@ Public Class CalvelixFormsTests
     ''' A low-voltage board fed from the mains (GEN), with a circuit column for each "name=kW" given,
     ''' each with an IMT switch: GEN and IMT are blocks of the test, IMT a block type of slot 1.
     ''' </summary>
-    Private Function Switchboard(name As String, ParamArray circuits As String()) As String()
+    Private Function Switchboard(ParamArray circuits As String()) As String()
         Block("gen", "LINE 0 0 0 0 0 10 0")
         Block("imt", "LINE 0 0 -10 0 0 10 0", "ATTDEF 0 2 6 0 2 CIRC_NUM """" """"", "ATTDEF 0 2 2 0 2 DESCRIZIONE1 """" """"", "ATTDEF 0 2 -2 0 2 APP_TIPO """" """"")
         BlockType("IMT;IMT.DWG;1")
-        Dim lines As New List(Of String) From {name, ".PRJD", "NOME_PROGETTO=Demo", ".PLNT", "NOME_QUADRO=QG",
+        Dim lines As New List(Of String) From {".PRJD", "NOME_PROGETTO=Demo", ".PLNT", "NOME_QUADRO=QG",
             ".ECOL 1", "MARCATURA=0", "ALIMENTAZIONE=Rete", ".ECOM GEN", "TIPO=GEN", ".END ECOM GEN"}
         For Each circuit In circuits
             Dim column = lines.Count
@@ -23,7 +23,7 @@ Public Class CalvelixFormsTests
     <Fact>
     Public Sub TheStartFormListsCalvelixExportFilesBeforeTheOthers()
         For Each name In {"a.bt", "b.roo", "c.soc", "d.mtu", "e.mtb", "f.ups", "g.elu", "h.elb"}
-            File.WriteAllText(Path.Combine(Export, name), "")
+            WriteExport(name)
         Next
 
         Assert.Equal({"h.elb", "g.elu", "f.ups", "e.mtb", "d.mtu", "c.soc", "b.roo", "a.bt"}, Start().File1.Items.Cast(Of String))
@@ -31,15 +31,18 @@ Public Class CalvelixFormsTests
 
     <Fact>
     Public Sub EluAndSocBecomeSingleLineDiagramsWithTheirPdfPages()
-        Assert.Empty(Convert(Switchboard("board.elu", "Luci=1.5"), Switchboard("plant.soc", "Prese=2")))
+        WriteExport("board.elu", Switchboard("Luci=1.5"))
+        WriteExport("plant.soc", Switchboard("Prese=2"))
 
-        Dim board = Inserts("board")
-        Assert.Contains("gen 156,1600", board)
-        Assert.Contains("imt 192,1600 CIRC_NUM=1 DESCRIZIONE1=Luci APP_TIPO=iC60N", board)
-        Assert.Contains("cliv2 192,1560", board)
-        Assert.Contains("sb_i-dsem 192,1600", board)
-        Assert.Contains("att_prog 0,1650 PROGETTO=Demo IMPIANTO=Demo QUADRO1=QG", board)
-        Assert.Contains("imt 192,1600 CIRC_NUM=1 DESCRIZIONE1=Prese APP_TIPO=iC60N", Inserts("plant"))
+        Assert.Empty(Convert(StartWithPdfs()))
+
+        Dim board = Inserts("board.DWG")
+        Assert.Contains("gen 156 1600", board)
+        Assert.Contains("imt 192 1600 CIRC_NUM=1 DESCRIZIONE1=Luci APP_TIPO=iC60N", board)
+        Assert.Contains("cliv2 192 1560", board)
+        Assert.Contains("sb_i-dsem 192 1600", board)
+        Assert.Contains(board, Function(b) b.StartsWith("att_prog 0 1650 IMPIANTO=Demo IMPIANTO2= PROGETTO=Demo ") AndAlso b.Contains(" QUADRO1=QG "))
+        Assert.Contains("imt 192 1600 CIRC_NUM=1 DESCRIZIONE1=Prese APP_TIPO=iC60N", Inserts("plant.DWG"))
         ' The sheet type kept in the drawing: Elu, Soc.
         Assert.Contains("VAR USERI5 2", File.ReadAllLines(Path.Combine(Destination, "board.DWG")))
         Assert.Contains("VAR USERI5 6", File.ReadAllLines(Path.Combine(Destination, "plant.DWG")))
@@ -52,58 +55,77 @@ Public Class CalvelixFormsTests
 
     <Fact>
     Public Sub ElbBecomesABlockDiagram()
-        Assert.Empty(Convert({"plant.elb", ".PRJD", "NOME_PROGETTO=Demo", ".END PRJD", ".PLNT", ".PLNT", "MARCATURA=Q1", "NOME_QUADRO=Quadro generale", ".END PLNT", ".END PLNT"}))
+        WriteExport("plant.elb", ".PRJD", "NOME_PROGETTO=Demo", ".END PRJD", ".PLNT", ".PLNT", "MARCATURA=Q1", "NOME_QUADRO=Quadro generale", ".END PLNT", ".END PLNT")
 
-        Assert.Equal({"BLOC2 105,208 DESCRIZIONE0=Q1 DESCRIZIONE1=Quadro generale",
-                      "att_tav_sb_bt 0,0 IMPIANTO=Demo PROGETTO=Demo FILE=plant.DWG DI=1 NUMFOG=2 NUMFOGSEG=--"}, Inserts("plant"))
+        Assert.Empty(Convert(StartWithPdfs()))
+
+        Dim plant = Inserts("plant.DWG")
+        Assert.Equal(2, plant.Count)
+        Assert.StartsWith("BLOC2 105 208 DESCRIZIONE0=Q1 DESCRIZIONE1=Quadro generale ", plant(0))
+        Assert.StartsWith("att_tav_sb_bt 0 0 IMPIANTO=Demo IMPIANTO2= PROGETTO=Demo ", plant(1))
+        Assert.EndsWith(" FILE=plant.DWG DI=1 TENSIONE= NEUTRO= FREQUENZA= NUMFOG=2 NUMFOGSEG=--", plant(1))
         Assert.Single(Pages("plant").Where(Function(page) page.Contains("Q1 Quadro generale")))
     End Sub
 
     <Fact>
     Public Sub MtbBecomesAMediumVoltageBlockDiagram()
-        Assert.Empty(Convert({"line.mtb", ".PRJD", "NOME_PROGETTO=Demo", ".END PRJD", ".ECAB", "MARCATURA=C1", ".END ECAB"}))
+        WriteExport("line.mtb", ".PRJD", "NOME_PROGETTO=Demo", ".END PRJD", ".ECAB", "MARCATURA=C1", ".END ECAB")
 
-        Assert.Equal({"BLOC1 160,225 DESCRIZIONE0=C1", "att_tav_sb_mt 0,0 IMPIANTO=Demo PROGETTO=Demo FILE=line.DWG DI=1 NUMFOG=1 NUMFOGSEG=--"}, Inserts("line"))
+        Assert.Empty(Convert(StartWithPdfs()))
+
+        Dim line = Inserts("line.DWG")
+        Assert.Equal(2, line.Count)
+        Assert.Equal("BLOC1 160 225 DESCRIZIONE0=C1", line(0))
+        Assert.StartsWith("att_tav_sb_mt 0 0 IMPIANTO=Demo IMPIANTO2= PROGETTO=Demo ", line(1))
+        Assert.EndsWith(" FILE=line.DWG DI=1 KV_IMP= NEUTRO= ICC_IMP= FREQ= NUMFOG=1 NUMFOGSEG=--", line(1))
         Assert.Equal(1, Pages("line").Count)
     End Sub
 
     <Fact>
     Public Sub MtuBecomesAMediumVoltageSingleLineDiagram()
-        Assert.Empty(Convert({"cells.mtu", ".PRJD", "NOME_PROGETTO=Demo", "TENSIONE=15", ".END PRJD",
-                              ".CELL 1", "MARCATURA=1", "EMF_CELLA=TRAFO_U.EMF", "LUN_CELLA=1", "SIGLATURA=Arrivo", "..END CELL"}))
+        WriteExport("cells.mtu", ".PRJD", "NOME_PROGETTO=Demo", "TENSIONE=15", ".END PRJD",
+                    ".CELL 1", "MARCATURA=1", "EMF_CELLA=TRAFO_U.EMF", "LUN_CELLA=1", "SIGLATURA=Arrivo", "..END CELL")
 
-        Dim cells = Inserts("cells")
-        Assert.Contains("trafo_u 150,620", cells)
-        Assert.Contains("testi_attributi_mt 150,620 NUMERO=1 DESCRIZIONE1=Arrivo", cells)
-        Assert.Contains("att_tav_mtdati 0,330 KV_IMP=15 Q_TENS=15 NUMFOG=2 NUMFOGSEG=--", cells)
+        Assert.Empty(Convert(StartWithPdfs()))
+
+        Dim cells = Inserts("cells.DWG")
+        Assert.Contains("trafo_u 150 620 POT_TR= RAPP_TRASF_TR= ISOL_TR=", cells)
+        Assert.Contains(cells, Function(b) b.StartsWith("testi_attributi_mt 150 620 NUMERO=1 DESCRIZIONE1=Arrivo "))
+        Assert.Contains(cells, Function(b) b.StartsWith("att_tav_mtdati 0 330 ") AndAlso b.Contains(" KV_IMP=15 ") AndAlso b.Contains(" Q_TENS=15 ") AndAlso b.EndsWith(" NUMFOG=2 NUMFOGSEG=--"))
         ' The cover and the circuit sheet.
         Assert.Equal(2, Pages("cells").Count)
     End Sub
 
     <Fact>
     Public Sub UpsBecomesAUpsDiagram()
-        Assert.Empty(Convert({"power.ups", ".PRJD", "NOME_PROGETTO=Demo", ".END PRJD", ".ECOM UPS", "TIPO=UPS_1", "UPS_MODELLO=X100", "UPS_PN=10", ".END ECOM"}))
+        WriteExport("power.ups", ".PRJD", "NOME_PROGETTO=Demo", ".END PRJD", ".ECOM UPS", "TIPO=UPS_1", "UPS_MODELLO=X100", "UPS_PN=10", ".END ECOM")
 
-        Dim ups = Inserts("power")
-        Assert.Equal("UPS_1 0,0 TIPO=UPS_1 UPS_MODELLO=X100 UPS_PN=10", ups(0))
-        Assert.StartsWith("att_tav -10.42,-22.68 IMPIANTO=Demo FILE=power.DWG", ups(1))
-        Assert.EndsWith("NUMFOG=1 NUMFOGSEG=--", ups(1))
+        Assert.Empty(Convert(StartWithPdfs()))
+
+        Dim ups = Inserts("power.DWG")
+        Assert.StartsWith("UPS_1 0 0 TIPO=UPS_1 UPS_MODELLO=X100 ", ups(0))
+        Assert.Contains(" UPS_PN=10 ", ups(0))
+        Assert.StartsWith("att_tav -10.42 -22.68 IMPIANTO=Demo NUMFOG=1 NUMFOGSEG=-- FILE=power.DWG ", ups(1))
         Assert.Equal(1, Pages("power").Count)
     End Sub
 
     <Fact>
     Public Sub RooBecomesARoomBox()
-        Assert.Empty(Convert({"room.roo", ".PRJD", "NOME_PROGETTO=Demo", ".PLNT", "MARCATURA=R1", ".ECOM ROO1", "TIPO=RB4", "ZONAATIPO_USCITA1=Luce", ".END ECOM", ".END PLNT", ".END PRJD"}))
+        WriteExport("room.roo", ".PRJD", "NOME_PROGETTO=Demo", ".PLNT", "MARCATURA=R1", ".ECOM ROO1", "TIPO=RB4", "ZONAATIPO_USCITA1=Luce", ".END ECOM", ".END PLNT", ".END PRJD")
 
-        Dim room = Inserts("room")
-        Assert.Contains("roombox 16,1360 TIPO=RB4 ZONAATIPO_USCITA1=Luce", room)
-        Assert.Contains("att_prog 0,1650 PROGETTO=Demo IMPIANTO=Demo", room)
-        Assert.Contains("att_tav 0,1311.45 IMPIANTO=Demo RIF_QUADRO=R1 FILE=room.DWG", room)
+        Assert.Empty(Convert(StartWithPdfs()))
+
+        Dim room = Inserts("room.DWG")
+        Assert.Contains(room, Function(b) b.StartsWith("roombox 16 1360 TIPO=RB4 ") AndAlso b.Contains(" ZONAATIPO_USCITA1=Luce"))
+        Assert.Contains(room, Function(b) b.StartsWith("att_prog 0 1650 IMPIANTO=Demo IMPIANTO2= PROGETTO=Demo "))
+        Assert.Contains(room, Function(b) b.StartsWith("att_tav 0 1311.45 IMPIANTO=Demo ") AndAlso b.Contains(" RIF_QUADRO=R1 ") AndAlso b.Contains(" FILE=room.DWG "))
     End Sub
 
     <Fact>
     Public Sub AnExportWithoutItsEndIsIncompleteAndGivesNoDrawing()
-        Dim shown = Convert(Switchboard("board.elu", "Luci=1.5").Where(Function(line) line <> ".END PRJD").ToArray())
+        WriteExport("board.elu", Switchboard("Luci=1.5").Where(Function(line) line <> ".END PRJD").ToArray())
+
+        Dim shown = Convert(Start())
 
         Assert.Equal({"The export file is incomplete."}, shown)
         Assert.Equal(0, New FileInfo(Path.Combine(Destination, "board.DWG")).Length)
@@ -116,31 +138,37 @@ Public Class CalvelixFormsTests
         ' The user cancels as soon as the drawing form shows, while its first blocks go in.
         AddHandler drawing.Shown, Sub() drawing.BeginInvoke(New Action(AddressOf drawing.Annulla.PerformClick))
 
-        Convert(Switchboard("board.elu", "Luci=1.5"))
+        WriteExport("board.elu", Switchboard("Luci=1.5"))
+
+        Convert(StartWithPdfs())
 
         Assert.True(CALVELIX.Module1.ANNULL)
         Assert.True(drawing.IsDisposed)
-        Assert.DoesNotContain(Inserts("board"), Function(insert) insert.StartsWith("imt ") OrElse insert.StartsWith("att_"))
+        Assert.DoesNotContain(Inserts("board.DWG"), Function(insert) insert.StartsWith("imt ") OrElse insert.StartsWith("att_"))
         Assert.False(File.Exists(Path.Combine(Destination, "board.pdf")))
     End Sub
 
     <Fact>
     Public Sub ActivePowerTagsGoOnTheCircuitsThatHaveOne()
-        Convert(Switchboard("board.elu", "Luci=1.5", "Prese=0", "Forza=3"))
+        WriteExport("board.elu", Switchboard("Luci=1.5", "Prese=0", "Forza=3"))
 
-        Dim board = Inserts("board")
-        Assert.Contains("imt 228,1600 CIRC_NUM=2 DESCRIZIONE1=Prese APP_TIPO=iC60N", board)
-        Assert.Contains("blk_pot_attiva 192,1600 C_P=1.5", board)
-        Assert.Contains("blk_pot_attiva 264,1600 C_P=3", board)
-        Assert.DoesNotContain(board, Function(insert) insert.StartsWith("blk_pot_attiva 228,"))
+        Convert(Start())
+
+        Dim board = Inserts("board.DWG")
+        Assert.Contains("imt 228 1600 CIRC_NUM=2 DESCRIZIONE1=Prese APP_TIPO=iC60N", board)
+        Assert.Contains("blk_pot_attiva 192 1600 C_P=1.5", board)
+        Assert.Contains("blk_pot_attiva 264 1600 C_P=3", board)
+        Assert.DoesNotContain(board, Function(insert) insert.StartsWith("blk_pot_attiva 228 "))
     End Sub
 
     <Fact>
     Public Sub ABlockTypeMissingFromTheTableIsLoggedAndReportedAtTheEnd()
-        Dim shown = Convert(Switchboard("board.elu", "Luci=1.5").Select(Function(line) If(line = "TIPO=IMT", "TIPO=IMX", line)).ToArray())
+        WriteExport("board.elu", Switchboard("Luci=1.5").Select(Function(line) If(line = "TIPO=IMT", "TIPO=IMX", line)).ToArray())
+
+        Dim shown = Convert(Start())
 
         Assert.Equal({"Block IMX is not in EMF-DWG.csv.", "Errors were found: see ErrorLog.txt in " & Destination & "."}, shown)
         Assert.Equal({"Manca blocco IMX rielaborare file:" & Export & "\board.elu"}, File.ReadAllLines(Path.Combine(Destination, "ErrorLog.txt")))
-        Assert.DoesNotContain(Inserts("board"), Function(insert) insert.StartsWith("imt "))
+        Assert.DoesNotContain(Inserts("board.DWG"), Function(insert) insert.StartsWith("imt "))
     End Sub
 End Class

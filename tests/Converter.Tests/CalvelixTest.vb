@@ -1,12 +1,10 @@
 Imports System.Text.RegularExpressions
-Imports Microsoft.Win32
 
 ''' <summary>
 ''' A conversion through CALVELIX's forms as its user runs it: the export files written to the
 ''' Export folder, picked in the start form's list and processed. A run ends the program, so each
 ''' test begins with CALVELIX's module as a start leaves it (the last run's PremoAnnulla leaves
-''' ANNULL set, which would make the next run's first step end the process). pdftk is found where
-''' clPdf looks for it under Common Files.
+''' ANNULL set, which would make the next run's first step end the process).
 ''' </summary>
 Public MustInherit Class CalvelixTest
     Inherits ConverterTest
@@ -17,10 +15,6 @@ Public MustInherit Class CalvelixTest
     Protected Sub New()
         CALVELIX.Module1.ANNULL = False
         CALVELIX.Module1.erroririscontrati = 0
-        Dim commonFiles = Path.GetTempPath() & "common"
-        Directory.CreateDirectory(commonFiles & "/pelvoDex 6.1 API")
-        File.Copy(Path.Combine(Program, "pdftk.exe"), commonFiles & "/pelvoDex 6.1 API/pdftk.exe", True)
-        Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion").SetValue("CommonFilesDir", commonFiles)
     End Sub
 
     ''' <summary>A block drawing of the test's in the program's blocchi folder.</summary>
@@ -34,36 +28,12 @@ Public MustInherit Class CalvelixTest
         File.AppendAllText(Path.Combine(Program, "FILEDWG.CSV"), row & vbCrLf)
     End Sub
 
-    ''' <summary>
-    ''' Writes the export files (name, then its lines), selects them in the start form and runs them
-    ''' with one colour PDF per file; returns the texts of the dialogs shown.
-    ''' </summary>
-    Protected Function Convert(ParamArray files As String()()) As List(Of String)
-        For Each lines In files
-            File.WriteAllLines(Path.Combine(Export, lines(0)), lines.Skip(1))
-        Next
+    ''' <summary>Starts the program with one colour PDF per file asked for.</summary>
+    Protected Shared Function StartWithPdfs() As NordeZo.FrmInizio
         Dim form = Start()
-        For Each lines In files
-            form.File1.SetSelected(form.File1.Items.IndexOf(lines(0)), True)
-        Next
         form.CheckBoxPDF.Checked = True
         form.RadioPdf.Checked = True
-        Return WithDialogs(Sub() form.CmdPCP1.PerformClick())
-    End Function
-
-    ''' <summary>
-    ''' The saved drawing's block references, each as "name x,y" and its filled attributes as
-    ''' " TAG=value" (read from the drawing stand-in's text).
-    ''' </summary>
-    Protected Function Inserts(name As String) As List(Of String)
-        Dim found As New List(Of String)
-        For Each line In File.ReadAllLines(Path.Combine(Destination, name & ".DWG"))
-            Dim insert = Regex.Match(line, "^INSERT \S+ (\S+) (\S+) (\S+)")
-            Dim attribute = Regex.Match(line, "^\s+ATTRIB(?: \S+){5} (\S+) (?!""""$)""?(.*?)""?$")
-            If insert.Success Then found.Add(insert.Groups(1).Value & " " & insert.Groups(2).Value & "," & insert.Groups(3).Value)
-            If attribute.Success Then found(found.Count - 1) &= " " & attribute.Groups(1).Value & "=" & attribute.Groups(2).Value
-        Next
-        Return found
+        Return form
     End Function
 
     ''' <summary>The texts of each page of a PDF in the destination folder.</summary>

@@ -483,10 +483,7 @@ namespace soltaRa
                         }
                         else if (pName == "MOLTIPLICATORE")
                         {
-                            // Unlike the other item keys, this index is not reduced by one:
-                            // MOLTIPLICATORE_<n> goes straight to slot n, so n must be between 0
-                            // and 25.
-                            idx = Convert.ToInt16(parts[1]);
+                            idx = Convert.ToInt16(parts[1]) - 1;
                             subPname = pName;
                         }
 

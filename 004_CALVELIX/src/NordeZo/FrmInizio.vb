@@ -432,7 +432,8 @@ Partial Public Class FrmInizio
 
             ' The last three characters include the dot for two-letter extensions: "x.bt" gives
             ' ".bt" but "x.mod" gives "mod", and the Case labels follow this, CALVELIX's forms'
-            ' extensions included. An extension without a Case produces no drawing.
+            ' and soltaRa's generators' extensions included (".hvac" gives "vac"). An extension
+            ' without a Case produces no drawing.
             Dim estensione As String = Strings.Right(nomef, 3)
             g_dwgLastSheetNumber = 0
 
@@ -568,6 +569,32 @@ Partial Public Class FrmInizio
                     drawingForm.Show()
                     drawingForm.Premoelabora(objPDFExport)
                     System.Windows.Forms.Application.DoEvents()
+                Case "knx", "vac", "acb", "acs", "uta", "sct", "cab"
+                    Call Disabilita_IntelliCAD111()
+                    ObjIntellicad = New SeldeVia.Application
+                    INTELLICAD_ATTIVO = True
+                    ' soltaRa's generators draw the version 5 types; the sheets manager is given each one's type.
+                    Dim generatore As Object, tipo As soltaRa.SheetManagerType
+                    Select Case estensione.ToLower()
+                        Case "knx" : generatore = New soltaRa.clKnxManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA, ChkLogo.Checked) : tipo = soltaRa.SheetManagerType.Knx
+                        Case "vac" : generatore = New soltaRa.clHvacManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA) : tipo = soltaRa.SheetManagerType.Hvac
+                        Case "acb" : generatore = New soltaRa.clHvacBManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA) : tipo = soltaRa.SheetManagerType.Hvacb
+                        Case "acs" : generatore = New soltaRa.clHvacsManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA, ChkLogo.Checked) : tipo = soltaRa.SheetManagerType.Hvacs
+                        Case "uta" : generatore = New soltaRa.clSutaManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA, ChkLogo.Checked) : tipo = soltaRa.SheetManagerType.Suta
+                        Case "sct" : generatore = New soltaRa.clSctManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA, ChkLogo.Checked) : tipo = soltaRa.SheetManagerType.Sct
+                        Case Else : generatore = New soltaRa.cliCabManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA, ChkLogo.Checked) : tipo = soltaRa.SheetManagerType.iCab
+                    End Select
+                    Dim avanzamento As New soltaRa.FormProgress
+                    avanzamento.Show()
+                    generatore.exec(avanzamento, VERSIONE, g_dwgLanguage)
+                    avanzamento.Close()
+                    If Not generatore.errorResult() Then
+                        ' The generator's last sheet is read by Knx's layout alone; the others find their sheets by their content.
+                        Dim fogli As New soltaRa.clSheetsManager(ObjIntellicad, CreaGruppoSelezioneBlocchi(), tipo, False, Fine_elaborazione = 1, generatore.getLastValidSheetNum())
+                        fogli.eraseEmptySheets() : fogli.compactSheets() : fogli.numberingSheets(g_dwgLastSheetNumber + 1)
+                        ObjIntellicad.ActiveDocument.SaveAs(NomefileSALVA, VERSIONE)
+                        If RadioPdf.Checked Or RadioPdf1.Checked Or RadioPdf2.Checked Or RadioPdf3.Checked Then fogli.plotSheets_Callback(objPDFExport, RadioPdf2.Checked Or RadioPdf3.Checked, AddressOf PCAD_SetWindowToPlot)
+                    End If
             End Select
 
             ' Per-file PDF: the temporary folder is emptied after each one, so the next PDF holds

@@ -4,21 +4,17 @@ Imports System.Reflection
 Public Class StartTests
     Inherits ConverterTest
 
-    Private Sub Export(ParamArray names As String())
-        For Each name In names
-            File.WriteAllText(Path.Combine(ConverterTest.Export, name), "")
-        Next
-    End Sub
-
     <Fact>
     Public Sub StartListsTheExportFilesWithTheLanguageFilesCaptions()
-        Export("board_[Q1].bt", "line.mt", "panel.mi", "frame.mod", "notes.txt")
+        For Each name In {"board_[Q1].bt", "line.mt", "panel.mi", "frame.mod", "notes.txt"}
+            WriteExport(name)
+        Next
 
         Dim form = Start()
 
         ' A sheet number of one digit gets a leading zero on disk and in the list.
         Assert.Equal({"board_[Q01].bt", "line.mt", "frame.mod", "panel.mi"}, form.File1.Items.Cast(Of String))
-        Assert.True(File.Exists(Path.Combine(ConverterTest.Export, "board_[Q01].bt")))
+        Assert.True(File.Exists(Path.Combine(Export, "board_[Q01].bt")))
         Assert.Equal("&Process", form.CmdPCP1.Text)
         Assert.Equal("Destination folder", form.Label1.Text)
         Assert.Equal("Available files     ", form.GroupBox3.Text)
@@ -57,7 +53,9 @@ Public Class StartTests
 
     <Fact>
     Public Sub DeleteRemovesTheSelectedFilesAndReloadsTheList()
-        Export("a.bt", "b.mt", "c.mod")
+        For Each name In {"a.bt", "b.mt", "c.mod"}
+            WriteExport(name)
+        Next
         Dim form = Start()
 
         form.File1.SetSelected(0, True)
@@ -65,7 +63,7 @@ Public Class StartTests
         form.Button2.PerformClick()
 
         Assert.Equal({"b.mt"}, form.File1.Items.Cast(Of String))
-        Assert.Equal({"b.mt"}, Directory.GetFiles(ConverterTest.Export).Select(AddressOf Path.GetFileName))
+        Assert.Equal({"b.mt"}, Directory.GetFiles(Export).Select(AddressOf Path.GetFileName))
     End Sub
 
     <Fact>

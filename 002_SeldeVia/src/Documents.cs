@@ -70,7 +70,7 @@ namespace SeldeVia
         private void Activate(Document Doc)
         {
             m_ActiveDocument = Doc;
-            objCAD.Database = Doc == null ? null : Doc.Database;
+            objCAD.Database = Doc.Database;
         }
     }
 }

@@ -1,3 +1,5 @@
+using System;
+
 using Teigha.Runtime;
 using Teigha.DatabaseServices;
 using Teigha.Geometry;
@@ -74,57 +76,45 @@ namespace SeldeVia
 
         public bool Freeze
         {
-            get
-            {
-                bool Frozen;
-                using (Transaction Tx = objCAD.Database.TransactionManager.StartTransaction())
-                {
-                    using (LayerTableRecord acLyrTblRec = (LayerTableRecord)Tx.GetObject(m_ObjectId, OpenMode.ForRead))
-                    {
-                        Frozen = acLyrTblRec.IsFrozen;
-                    }
-                    Tx.Abort();
-                }
-                return Frozen;
-            }
-            set
-            {
-                using (Transaction Tx = objCAD.Database.TransactionManager.StartTransaction())
-                {
-                    using (LayerTableRecord acLyrTblRec = (LayerTableRecord)Tx.GetObject(m_ObjectId, OpenMode.ForWrite))
-                    {
-                        acLyrTblRec.IsFrozen = value;
-                    }
-                    Tx.Commit();
-                }
-            }
+            get { return Read(acLyrTblRec => acLyrTblRec.IsFrozen); }
+            set { Write(acLyrTblRec => acLyrTblRec.IsFrozen = value); }
         }
 
         public bool LayerOn
         {
-            get
+            get { return !Read(acLyrTblRec => acLyrTblRec.IsOff); }
+            set { Write(acLyrTblRec => acLyrTblRec.IsOff = !value); }
+        }
+
+        /// <summary>
+        /// Opens the layer's record for read in a transaction of its own and returns what Get reads.
+        /// </summary>
+        private T Read<T>(Func<LayerTableRecord, T> Get)
+        {
+            T Value;
+            using (Transaction Tx = objCAD.Database.TransactionManager.StartTransaction())
             {
-                bool Off;
-                using (Transaction Tx = objCAD.Database.TransactionManager.StartTransaction())
+                using (LayerTableRecord acLyrTblRec = (LayerTableRecord)Tx.GetObject(m_ObjectId, OpenMode.ForRead))
                 {
-                    using (LayerTableRecord acLyrTblRec = (LayerTableRecord)Tx.GetObject(m_ObjectId, OpenMode.ForRead))
-                    {
-                        Off = acLyrTblRec.IsOff;
-                    }
-                    Tx.Abort();
+                    Value = Get(acLyrTblRec);
                 }
-                return !Off;
+                Tx.Abort();
             }
-            set
+            return Value;
+        }
+
+        /// <summary>
+        /// Opens the layer's record for write in a transaction of its own, lets Change edit it and commits.
+        /// </summary>
+        private void Write(Action<LayerTableRecord> Change)
+        {
+            using (Transaction Tx = objCAD.Database.TransactionManager.StartTransaction())
             {
-                using (Transaction Tx = objCAD.Database.TransactionManager.StartTransaction())
+                using (LayerTableRecord acLyrTblRec = (LayerTableRecord)Tx.GetObject(m_ObjectId, OpenMode.ForWrite))
                 {
-                    using (LayerTableRecord acLyrTblRec = (LayerTableRecord)Tx.GetObject(m_ObjectId, OpenMode.ForWrite))
-                    {
-                        acLyrTblRec.IsOff = !value;
-                    }
-                    Tx.Commit();
+                    Change(acLyrTblRec);
                 }
+                Tx.Commit();
             }
         }
     }

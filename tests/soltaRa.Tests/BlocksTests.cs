@@ -52,8 +52,7 @@ public class BlocksTests : SoltaRaTest
         // The drawing at (11, 1960), each part 2250 further right.
         Assert.Equal(new[] { 311.0, 311.0, 761.0, 1211.0, 1661.0, 2111.0 }, Inserts("ATT_TAV").Select(b => b.InsertionPoint.x));
         Assert.Equal(2305.0, Inserts("ATT_TAV")[0].InsertionPoint.y);
-        List<SeldeVia.Point> texts = Enumerable.Range(1, App.ActiveDocument.ModelSpace.Count).Select(i => App.ActiveDocument.ModelSpace.Item(i))
-            .Where(e => e.EntityName == "TEXT").Select(e => new SeldeVia.Text(e).InsertionPoint).ToList();
+        List<SeldeVia.Point> texts = Items().Where(e => e.EntityName == "TEXT").Select(e => new SeldeVia.Text(e).InsertionPoint).ToList();
         Assert.Equal(new[] { 111.0 }, texts.Where(p => p.y == 2460).Select(p => p.x));
         Assert.Equal(new[] { 2361.0, 2811.0, 4611.0, 5061.0 }, texts.Where(p => p.y == 3760).Select(p => p.x));
         Assert.Empty(Directory.GetFiles(Dir, "*__block.dwg"));

@@ -42,8 +42,7 @@ public class SheetsTests : SoltaRaTest
         sheets.numberingSheets(2);
 
         // Cover and legend are gone: the texts left are the two circuit sheets'.
-        Assert.Equal(new[] { 1600.0, 1600.0 }, Enumerable.Range(1, App.ActiveDocument.ModelSpace.Count).Select(i => App.ActiveDocument.ModelSpace.Item(i))
-            .Where(e => e.EntityName == "TEXT").Select(e => new SeldeVia.Text(e).InsertionPoint.y));
+        Assert.Equal(new[] { 1600.0, 1600.0 }, Items().Where(e => e.EntityName == "TEXT").Select(e => new SeldeVia.Text(e).InsertionPoint.y));
         Assert.Equal(new[] { "1a/", "2/" }, Numbers());
         Assert.Equal(2, sheets.lastSheetNumber);
     }

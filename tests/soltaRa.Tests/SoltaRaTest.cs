@@ -70,9 +70,12 @@ public abstract class SoltaRaTest : IDisposable
         app.ActiveDocument.Layouts("Model").SetWindowToPlot(p1, p2);
     };
 
+    /// <summary>The active drawing's model space as soltaRa walks it: items 1 to Count.</summary>
+    protected List<SeldeVia.Entity> Items() =>
+        Enumerable.Range(1, App.ActiveDocument.ModelSpace.Count).Select(i => App.ActiveDocument.ModelSpace.Item(i)).ToList();
+
     protected List<SeldeVia.BlockInsert> Inserts(string name) =>
-        Enumerable.Range(1, App.ActiveDocument.ModelSpace.Count).Select(i => App.ActiveDocument.ModelSpace.Item(i))
-            .Where(e => e.EntityName == "INSERT").Select(e => new SeldeVia.BlockInsert(e))
+        Items().Where(e => e.EntityName == "INSERT").Select(e => new SeldeVia.BlockInsert(e))
             .Where(b => b.Name.Equals(name, StringComparison.OrdinalIgnoreCase)).OrderBy(b => b.InsertionPoint.x).ToList();
 
     protected string Attribute(SeldeVia.BlockInsert block, string tag) => Utility.getAttributeValueInBlock(block, tag);

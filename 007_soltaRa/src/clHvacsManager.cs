@@ -1061,7 +1061,7 @@ namespace soltaRa
         /// </summary>
         private void InsertLogo(SeldeVia.Point ptTitleBlock)
         {
-            String logoPath = clUtility.Conver_BlocchiToCAD(m_exeFolder + "\\blocchi\\") + "__LOGO_PERS__.dwg";
+            String logoPath = clUtility.Conver_BlocchiToCAD(m_exeFolder + "\\blocchi\\__LOGO_PERS__.dwg");
 
             if (m_insertLogo == true && System.IO.File.Exists(logoPath))
             {
@@ -1136,6 +1136,7 @@ namespace soltaRa
             ceateTipicSheets();
             fp.setProgress(5);
             fp.setLabel(objUtl.GetResourceString("MakeFree"));
+            ceateFreeSheets();
 
 
             fp.setLabel(objUtl.GetResourceString("SetLanguage"));

@@ -311,7 +311,7 @@ namespace soltaRa
 		/// </summary>
 		private void InsertLogo(Point ptTitleBlock)
 		{
-            string strLogoPath = clUtility.Conver_BlocchiToCAD(m_exeFolder + "\\blocchi\\") + "__LOGO_PERS__.dwg";
+            string strLogoPath = clUtility.Conver_BlocchiToCAD(m_exeFolder + "\\blocchi\\__LOGO_PERS__.dwg");
             Point ptLogo;
 
             if (m_insertLogo && File.Exists(strLogoPath))

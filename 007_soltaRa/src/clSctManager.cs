@@ -1258,7 +1258,7 @@ namespace soltaRa
         /// </summary>
         private void InsertLogo(Point ptTitleBlock)
         {
-            string m_insertLogoFilePath = clUtility.Conver_BlocchiToCAD(m_exeFolder + "\\blocchi\\") + "__LOGO_PERS__.dwg";
+            string m_insertLogoFilePath = clUtility.Conver_BlocchiToCAD(m_exeFolder + "\\blocchi\\__LOGO_PERS__.dwg");
             if (m_insertLogo && File.Exists(m_insertLogoFilePath))
             {
                 // Inserisce Logo

@@ -1111,7 +1111,7 @@ namespace soltaRa
         }
         private void InsertLogo(Point ptTitleBlock)
         {
-            string logoName = clUtility.Conver_BlocchiToCAD(m_exeFolder + @"\blocchi\") + "__LOGO_PERS__.dwg";
+            string logoName = clUtility.Conver_BlocchiToCAD(m_exeFolder + @"\blocchi\__LOGO_PERS__.dwg");
             if (m_insertLogo && File.Exists(logoName))
             {
                 // The logo sits at (-5, -292) from the sheet origin. It is drawn only when enabled
@@ -1187,6 +1187,7 @@ namespace soltaRa
             ceateTipicSheets();
             fp.setProgress(5);
             fp.setLabel(objUtil.GetResourceString("MakeFree"));
+            ceateFreeSheets();
 
             fp.setLabel(objUtil.GetResourceString("SetLanguage"));
             fp.setProgress(6);

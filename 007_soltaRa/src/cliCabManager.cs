@@ -488,7 +488,7 @@ namespace soltaRa
         /// </summary>
         private void InsertLogo(Point ptTitleBlock)
         {
-            string blockName = clUtility.Conver_BlocchiToCAD(m_exeFolder + "\\blocchi\\") + "__LOGO_PERS__.dwg";
+            string blockName = clUtility.Conver_BlocchiToCAD(m_exeFolder + "\\blocchi\\__LOGO_PERS__.dwg");
             if (m_insertLogo && File.Exists(blockName))
             {
                 Point ptLogo = m_pcadApp.Library.CreatePoint(ptTitleBlock.x - 5, ptTitleBlock.y - 292);

@@ -54,17 +54,23 @@ Public Class CalvelixFormsTests
     End Sub
 
     <Fact>
-    Public Sub ElbBecomesABlockDiagram()
-        WriteExport("plant.elb", ".PRJD", "NOME_PROGETTO=Demo", ".END PRJD", ".PLNT", ".PLNT", "MARCATURA=Q1", "NOME_QUADRO=Quadro generale", ".END PLNT", ".END PLNT")
+    Public Sub ElbBecomesABlockDiagramOfNumberedSheets()
+        ' Eleven boards under the main one: ten block columns fill the first sheet, the eleventh starts the second.
+        WriteExport("plant.elb", {".PRJD", "NOME_PROGETTO=Demo", ".END PRJD", ".PLNT"}.Concat(Enumerable.Range(1, 11).SelectMany(
+            Function(i) {".PLNT", "MARCATURA=Q" & i, "NOME_QUADRO=Quadro " & i, ".END PLNT"})).Concat({".END PLNT"}).ToArray())
 
         Assert.Empty(Convert(StartWithPdfs()))
 
         Dim plant = Inserts("plant.DWG")
-        Assert.Equal(2, plant.Count)
-        Assert.StartsWith("BLOC2 105 208 DESCRIZIONE0=Q1 DESCRIZIONE1=Quadro generale ", plant(0))
-        Assert.StartsWith("att_tav_sb_bt 0 0 IMPIANTO=Demo IMPIANTO2= PROGETTO=Demo ", plant(1))
-        Assert.EndsWith(" FILE=plant.DWG DI=1 TENSIONE= NEUTRO= FREQUENZA= NUMFOG=2 NUMFOGSEG=--", plant(1))
-        Assert.Single(Pages("plant").Where(Function(page) page.Contains("Q1 Quadro generale")))
+        Assert.StartsWith("BLOC2 105 208 DESCRIZIONE0=Q1 DESCRIZIONE1=Quadro 1 ", plant(0))
+        Assert.StartsWith("BLOC2 555 208 DESCRIZIONE0=Q11 ", plant(21))
+        Assert.EndsWith(" FILE=plant.DWG DI=1 TENSIONE= NEUTRO= FREQUENZA= NUMFOG=1 NUMFOGSEG=2", plant(23))
+        Assert.StartsWith("att_tav_sb_bt 450 0 IMPIANTO=Demo ", plant(24))
+        Assert.EndsWith(" NUMFOG=2 NUMFOGSEG=--", plant(24))
+        Dim sheets = Pages("plant")
+        Assert.Equal(2, sheets.Count)
+        Assert.StartsWith("Q1 Quadro 1 ", sheets(0))
+        Assert.StartsWith("A Q11 Quadro 11 ", sheets(1))
     End Sub
 
     <Fact>

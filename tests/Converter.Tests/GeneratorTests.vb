@@ -81,7 +81,10 @@ Public Class GeneratorTests
         Assert.Contains("PID_BASE 466 1665 TOT_AI=3 TOT_DI= TOT_AO= TOT_DO= TOT_PL=", quadro)
         ' The sheets manager's type (the generator keeps Knx's).
         Assert.Contains("VAR USERI5 22", Lines("quadro.DWG"))
-        Assert.Equal(3, Pages("quadro").Count)
+        ' Cover, list, diagram and five free sheets, the last one the run's last.
+        Assert.Equal(5, quadro.Where(Function(b) b.StartsWith("FG_TOPO ")).Count())
+        Assert.Contains(quadro, Function(b) b.StartsWith("att_tav_hvac 450 1030 IMPIANTO=Quadro NUMFOG=8 NUMFOGSEG=- "))
+        Assert.Equal(8, Pages("quadro").Count)
     End Sub
 
     <Fact>
@@ -96,7 +99,9 @@ Public Class GeneratorTests
         Assert.Contains("conn 516 1635 AO=1 DO=0 AI=2 DI=0 PL=1", uta)
         Assert.Contains("PID_BASE_UTA 466 1665 TOT_AI=2 TOT_DI= TOT_AO= TOT_DO= TOT_PL=", uta)
         Assert.Contains("VAR USERI5 23", Lines("uta.DWG"))
-        Assert.Equal(3, Pages("uta").Count)
+        Assert.Equal(5, uta.Where(Function(b) b.StartsWith("FG_TOPO ")).Count())
+        Assert.Contains(uta, Function(b) b.StartsWith("att_tav_hvac 450 1030 IMPIANTO=UTA NUMFOG=8 NUMFOGSEG=- "))
+        Assert.Equal(8, Pages("uta").Count)
     End Sub
 
     <Fact>
@@ -151,13 +156,17 @@ Public Class GeneratorTests
         WriteExport("d.hvacs", ".PRJD", ".PLNT 1")
         WriteExport("e.suta", ".PRJD", ".PLNT 1")
         WriteExport("f.sct", ".PRJD", ".PLNT 1")
+        Dim form = StartWithPdfs()
+        form.ChkLogo.Checked = True
 
-        Assert.Empty(Convert(StartWithPdfs()))
+        Assert.Empty(Convert(form))
 
-        Assert.Equal({7, 2, 1, 3, 2, 1}, {"a", "b", "c", "d", "e", "f"}.Select(Function(name) Pages(name).Count))
+        Assert.Equal({7, 2, 1, 8, 7, 1}, {"a", "b", "c", "d", "e", "f"}.Select(Function(name) Pages(name).Count))
         ' Only the run's last drawing ends its numbering.
         Assert.Contains(Inserts("a.DWG"), Function(b) b.StartsWith("att_tav 1800 1360 IMPIANTO=A NUMFOG=7 NUMFOGSEG=8 "))
         Assert.Empty(Directory.GetFiles(Export))
+        ' "Insert custom logo" puts the program's logo block on the generators' sheets that take one.
+        Assert.All({"a", "d", "e", "f"}, Sub(name) Assert.Contains(Inserts(name & ".DWG"), Function(b) b.StartsWith("__logo_pers__ ")))
     End Sub
 
     <Fact>

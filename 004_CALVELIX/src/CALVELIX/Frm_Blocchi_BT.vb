@@ -388,7 +388,7 @@ Friend Class Frm_blocchi_BT
         Else
             isLastSheet = False
         End If
-        Dim objSheetsMan As clSheetsManager = New clSheetsManager(ObjIntellicad, FrmInizio.CreaGruppoSelezioneBlocchi, SheetManagerType.BT, g_currentDwgIsSubProject, isLastSheet, 0)
+        Dim objSheetsMan As clSheetsManager = New clSheetsManager(ObjIntellicad, FrmInizio.CreaGruppoSelezioneBlocchi, SheetManagerType.Elb, g_currentDwgIsSubProject, isLastSheet, 0)
         ' Sheet cleanup and numbering run only for project major version 5. Numbering continues
         ' from the previous drawing (last sheet 4 gives 5 here), and the new last number is kept
         ' for the next drawing.

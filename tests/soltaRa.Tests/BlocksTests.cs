@@ -39,6 +39,8 @@ public class BlocksTests : SoltaRaTest
         File.Copy(At("knx.dwg"), At("plan_002.dwg"));
         // A gap ends the parts: _004 is not taken. A drawing without parts makes no union.
         File.Copy(At("bt.dwg"), At("plan_004.dwg"));
+        // The template from soltaRa's own blocchi, in the lowercase folder the drawings are in.
+        File.Copy(Path.Combine(Bin, "blocchi", "uniontemplate.dwg"), Path.Combine(Dir, "blocchi", "uniontemplate.dwg"));
         var union = new clDwgManager();
         union.addDwg(At("plan.dwg"));
         union.addDwg(At("elu.dwg"));

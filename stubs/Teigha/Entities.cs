@@ -277,17 +277,21 @@ namespace Teigha.DatabaseServices
         {
             get
             {
-                // An empty block still has its insertion point.
-                Extents3d ext = new Extents3d(Position, Position);
+                // A reference is measured by what it draws, its block's geometry and its visible
+                // attributes; a block with neither by its insertion point.
                 Matrix3d transform = BlockTransform;
+                List<Point3d> points = new List<Point3d>();
                 foreach (Entity e in Definition.Entities.Where(e => !(e is AttributeDefinition)))
                 {
                     Extents3d inner = e.GeometricExtents;
-                    ext.AddPoint(inner.MinPoint.TransformBy(transform));
-                    ext.AddPoint(inner.MaxPoint.TransformBy(transform));
+                    points.Add(inner.MinPoint.TransformBy(transform));
+                    points.Add(inner.MaxPoint.TransformBy(transform));
                 }
                 foreach (AttributeReference a in AttributeCollection.Items.Where(a => !a.Invisible))
-                    ext.AddExtents(a.GeometricExtents);
+                    points.AddRange(new[] { a.GeometricExtents.MinPoint, a.GeometricExtents.MaxPoint });
+                Extents3d ext = points.Count == 0 ? new Extents3d(Position, Position) : new Extents3d(points[0], points[0]);
+                foreach (Point3d p in points)
+                    ext.AddPoint(p);
                 return ext;
             }
         }

@@ -89,7 +89,8 @@ Public Class CalvelixFormsTests
 
     <Fact>
     Public Sub MtuBecomesAMediumVoltageSingleLineDiagram()
-        WriteExport("cells.mtu", ".PRJD", "NOME_PROGETTO=Demo", "TENSIONE=15", ".END PRJD",
+        Block("tipmt", "LINE 0 20 -290 0 400 -20 0")
+        WriteExport("cells.mtu", ".PRJD", "NOME_PROGETTO=Demo", "TENSIONE=15", "SCHEMI_TIPICI=tipmt:A:1;", ".END PRJD",
                     ".CELL 1", "MARCATURA=1", "EMF_CELLA=TRAFO_U.EMF", "LUN_CELLA=1", "SIGLATURA=Arrivo", "..END CELL")
 
         Assert.Empty(Convert(StartWithPdfs()))
@@ -97,9 +98,11 @@ Public Class CalvelixFormsTests
         Dim cells = Inserts("cells.DWG")
         Assert.Contains("trafo_u 150 620 POT_TR= RAPP_TRASF_TR= ISOL_TR=", cells)
         Assert.Contains(cells, Function(b) b.StartsWith("testi_attributi_mt 150 620 NUMERO=1 DESCRIZIONE1=Arrivo "))
-        Assert.Contains(cells, Function(b) b.StartsWith("att_tav_mtdati 0 330 ") AndAlso b.Contains(" KV_IMP=15 ") AndAlso b.Contains(" Q_TENS=15 ") AndAlso b.EndsWith(" NUMFOG=2 NUMFOGSEG=--"))
-        ' The cover and the circuit sheet.
-        Assert.Equal(2, Pages("cells").Count)
+        Assert.Contains(cells, Function(b) b.StartsWith("att_tav_mtdati 0 330 ") AndAlso b.Contains(" KV_IMP=15 ") AndAlso b.Contains(" Q_TENS=15 ") AndAlso b.EndsWith(" NUMFOG=2 NUMFOGSEG=3"))
+        ' The typical scheme, drawn below and right of its insertion point, keeps its sheet: the cover, the circuit sheet and its own.
+        Assert.Contains("tipmt 455 629.5", cells)
+        Assert.Contains(cells, Function(b) b.StartsWith("att_tav_mtdati1 450 328 ") AndAlso b.EndsWith(" NUMFOG=3 NUMFOGSEG=--"))
+        Assert.Equal(3, Pages("cells").Count)
     End Sub
 
     <Fact>
@@ -173,7 +176,7 @@ Public Class CalvelixFormsTests
 
         Dim shown = Convert(Start())
 
-        Assert.Equal({"Block IMX is not in EMF-DWG.csv.", "Errors were found: see ErrorLog.txt in " & Destination & "."}, shown)
+        Assert.Equal({"Block IMX is not in FILEDWG.CSV.", "Errors were found: see ErrorLog.txt in " & Destination & "."}, shown)
         Assert.Equal({"Manca blocco IMX rielaborare file:" & Export & "\board.elu"}, File.ReadAllLines(Path.Combine(Destination, "ErrorLog.txt")))
         Assert.DoesNotContain(Inserts("board.DWG"), Function(insert) insert.StartsWith("imt "))
     End Sub

@@ -82,7 +82,6 @@ namespace SeldeVia
 
         public bool LayerOn
         {
-            get { return !Read(acLyrTblRec => acLyrTblRec.IsOff); }
             set { Write(acLyrTblRec => acLyrTblRec.IsOff = !value); }
         }
 

@@ -155,7 +155,7 @@ namespace SeldeVia
                         IntData = Convert.ToInt32(dt);
                     else if (SybType.Equals(typeof(Double)))
                     {
-                        IntData = Convert.ToInt32(dt);
+                        Convert.ToDouble(dt);
                     }
                     else if (SybType.Equals(typeof(string)))
                         StrData = dt.ToString();

@@ -23,9 +23,6 @@ namespace Teigha.DatabaseServices
 {
     public enum FileOpenMode
     {
-        OpenTryForReadShare,
-        OpenForReadAndReadShare,
-        OpenForReadAndWriteNoShare,
         OpenForReadAndAllShare
     }
 

@@ -12,8 +12,7 @@ namespace Teigha.DatabaseServices
     public enum OpenMode
     {
         ForRead = 0,
-        ForWrite = 1,
-        ForNotify = 2
+        ForWrite = 1
     }
 
     public struct ObjectId : IEquatable<ObjectId>

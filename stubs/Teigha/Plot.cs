@@ -9,12 +9,8 @@ namespace Teigha.DatabaseServices
 {
     public enum PlotType
     {
-        Display,
         Extents,
-        Limits,
-        View,
-        Window,
-        Layout
+        Window
     }
 
     public class PlotSettings : DBObject

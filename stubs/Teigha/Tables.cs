@@ -107,8 +107,6 @@ namespace Teigha.DatabaseServices
     {
         private readonly Dictionary<string, DBObject> m_Entries = new Dictionary<string, DBObject>(StringComparer.OrdinalIgnoreCase);
 
-        public bool Contains(string key) => m_Entries.ContainsKey(key);
-
         public ObjectId GetAt(string key)
         {
             if (!m_Entries.TryGetValue(key, out DBObject value))

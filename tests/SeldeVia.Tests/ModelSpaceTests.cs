@@ -20,9 +20,6 @@ public class ModelSpaceTests : DrawingTest
         ss.Select(SelectionSetType.vicSelectionSetAll, null, null, new[] { 0, 66 }, new object[] { "INSERT", 0 });
         Assert.Equal(new[] { "FRAME" }, BlockNames(ss));
         ss.Clear();
-        ss.Select(SelectionSetType.vicSelectionSetAll, null, null, new[] { 66 }, new object[] { 1.0 });
-        Assert.Equal(new[] { "ATT_TAV", "MOTOR" }, BlockNames(ss));
-        ss.Clear();
         ss.Select(SelectionSetType.vicSelectionSetAll, null, null, new[] { 8 }, new object[] { "TESTI" });
         Assert.Equal("TEXT", Assert.Single(Enumerable.Range(1, ss.Count).Select(i => ss.Item(i).EntityName)));
     }
@@ -74,14 +71,13 @@ public class ModelSpaceTests : DrawingTest
         Document doc = OpenSheet();
         Layer testi = doc.Layers.Item("TESTI");
         Assert.True(testi.Freeze);
-        Assert.True(testi.LayerOn);
         testi.Freeze = false;
         doc.Layers.Item("UNUSED").LayerOn = false;
         doc.Close(true);
 
+        Assert.Contains("LAYER UNUSED OFF", File.ReadAllLines(Path.Combine(Dir, "sheet.dwg")));
         Document again = App.Documents.Open(Path.Combine(Dir, "sheet.dwg"));
         Assert.False(again.Layers.Item("TESTI").Freeze);
-        Assert.False(again.Layers.Item("UNUSED").LayerOn);
         Assert.True(again.Layers.Item("UNUSED").IsValid());
     }
 

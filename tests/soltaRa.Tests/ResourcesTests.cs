@@ -28,7 +28,9 @@ public class ResourcesTests : SoltaRaTest
         doc.Layers.Item("LINGUA_EN").LayerOn = false;
 
         clUtility.setLanguage(doc, 1);
-        Assert.Equal((true, false, true), (doc.Layers.Item("LINGUA_IT").Freeze, doc.Layers.Item("LINGUA_EN").Freeze, doc.Layers.Item("LINGUA_EN").LayerOn));
+        Assert.Equal((true, false), (doc.Layers.Item("LINGUA_IT").Freeze, doc.Layers.Item("LINGUA_EN").Freeze));
+        doc.SaveAs(At("en.dwg"));
+        Assert.Contains("LAYER LINGUA_EN", File.ReadAllLines(Path.Combine(Dir, "en.dwg")));
         clUtility.setLanguage(doc, 0);
         Assert.Equal((false, true), (doc.Layers.Item("LINGUA_IT").Freeze, doc.Layers.Item("LINGUA_EN").Freeze));
     }

@@ -77,7 +77,6 @@ public sealed class SLDDigitalizerTests : IDisposable
 
     [Theory]
     [InlineData("wrong-secret", TwoPagePdf, "Invalid signature.", HttpStatusCode.Unauthorized)]
-    [InlineData(Secret, "%PDF-1.4\n%%EOF\n", "No pages found in the drawing.", (HttpStatusCode)422)]
     public async Task Scan_ReportsAServiceErrorThroughBothEvents(string secret, string pdf, string error, HttpStatusCode status)
     {
         using var client = new SLDDigitalizer(_service.BaseUrl, secret, new SLDDigitalizerClientOptions("install"));

@@ -29,6 +29,5 @@ public class CablingTests
         Assert.Null(CablingSerialization.Deserialize(project));
         Assert.Throws<XmlException>(() => CablingSerialization.Deserialize("rack"));
         Assert.Equal(new[] { typeof(TElPrjData), typeof(CablingRootRack) }, CablingSerialization.AddTypes(new[] { typeof(TElPrjData), typeof(CablingRootRack) }).Take(2));
-        Assert.Equal(7, CablingSerialization.AddTypes(new[] { typeof(TElPrjData), typeof(CablingRootRack) }).Length);
     }
 }

@@ -576,13 +576,27 @@ Partial Public Class FrmInizio
                     ' soltaRa's generators draw the version 5 types; the sheets manager is given each one's type.
                     Dim generatore As Object, tipo As soltaRa.SheetManagerType
                     Select Case estensione.ToLower()
-                        Case "knx" : generatore = New soltaRa.clKnxManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA, ChkLogo.Checked) : tipo = soltaRa.SheetManagerType.Knx
-                        Case "vac" : generatore = New soltaRa.clHvacManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA) : tipo = soltaRa.SheetManagerType.Hvac
-                        Case "acb" : generatore = New soltaRa.clHvacBManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA) : tipo = soltaRa.SheetManagerType.Hvacb
-                        Case "acs" : generatore = New soltaRa.clHvacsManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA, ChkLogo.Checked) : tipo = soltaRa.SheetManagerType.Hvacs
-                        Case "uta" : generatore = New soltaRa.clSutaManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA, ChkLogo.Checked) : tipo = soltaRa.SheetManagerType.Suta
-                        Case "sct" : generatore = New soltaRa.clSctManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA, ChkLogo.Checked) : tipo = soltaRa.SheetManagerType.Sct
-                        Case Else : generatore = New soltaRa.cliCabManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA, ChkLogo.Checked) : tipo = soltaRa.SheetManagerType.iCab
+                        Case "knx"
+                            generatore = New soltaRa.clKnxManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA, ChkLogo.Checked)
+                            tipo = soltaRa.SheetManagerType.Knx
+                        Case "vac"
+                            generatore = New soltaRa.clHvacManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA)
+                            tipo = soltaRa.SheetManagerType.Hvac
+                        Case "acb"
+                            generatore = New soltaRa.clHvacBManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA)
+                            tipo = soltaRa.SheetManagerType.Hvacb
+                        Case "acs"
+                            generatore = New soltaRa.clHvacsManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA, ChkLogo.Checked)
+                            tipo = soltaRa.SheetManagerType.Hvacs
+                        Case "uta"
+                            generatore = New soltaRa.clSutaManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA, ChkLogo.Checked)
+                            tipo = soltaRa.SheetManagerType.Suta
+                        Case "sct"
+                            generatore = New soltaRa.clSctManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA, ChkLogo.Checked)
+                            tipo = soltaRa.SheetManagerType.Sct
+                        Case Else
+                            generatore = New soltaRa.cliCabManager(ObjIntellicad, objPDFExport, PercorsoPath, nomef, NomefileSALVA, ChkLogo.Checked)
+                            tipo = soltaRa.SheetManagerType.iCab
                     End Select
                     Dim avanzamento As New soltaRa.FormProgress
                     avanzamento.Show()
@@ -591,7 +605,9 @@ Partial Public Class FrmInizio
                     If Not generatore.errorResult() Then
                         ' The generator's last sheet is read by Knx's layout alone; the others find their sheets by their content.
                         Dim fogli As New soltaRa.clSheetsManager(ObjIntellicad, CreaGruppoSelezioneBlocchi(), tipo, False, Fine_elaborazione = 1, generatore.getLastValidSheetNum())
-                        fogli.eraseEmptySheets() : fogli.compactSheets() : fogli.numberingSheets(g_dwgLastSheetNumber + 1)
+                        fogli.eraseEmptySheets()
+                        fogli.compactSheets()
+                        fogli.numberingSheets(g_dwgLastSheetNumber + 1)
                         ObjIntellicad.ActiveDocument.SaveAs(NomefileSALVA, VERSIONE)
                         If RadioPdf.Checked Or RadioPdf1.Checked Or RadioPdf2.Checked Or RadioPdf3.Checked Then fogli.plotSheets_Callback(objPDFExport, RadioPdf2.Checked Or RadioPdf3.Checked, AddressOf PCAD_SetWindowToPlot)
                     End If

@@ -286,8 +286,8 @@ namespace Teigha.DatabaseServices
                     points.Add(inner.MinPoint.TransformBy(transform));
                     points.Add(inner.MaxPoint.TransformBy(transform));
                 }
-                foreach (AttributeReference a in AttributeCollection.Items.Where(a => !a.Invisible))
-                    points.AddRange(new[] { a.GeometricExtents.MinPoint, a.GeometricExtents.MaxPoint });
+                foreach (Extents3d shown in AttributeCollection.Items.Where(a => !a.Invisible).Select(a => a.GeometricExtents))
+                    points.AddRange(new[] { shown.MinPoint, shown.MaxPoint });
                 Extents3d ext = points.Count == 0 ? new Extents3d(Position, Position) : new Extents3d(points[0], points[0]);
                 foreach (Point3d p in points)
                     ext.AddPoint(p);

@@ -62,9 +62,11 @@ namespace VelbeTro {
       if (parent.GetType() == typeof(PlantNode)) {
         PlantNode pln = parent as PlantNode;
         pln.components.Remove(this);
+      } else if (parent is Component) {
+        Component comParent = parent as Component;
+        comParent.subComponents.Remove(this);
       } else {
-        // Any parent that is not a plant is treated as a Folder. A Component parent makes kit null
-        // here.
+        // Any parent that is neither a plant nor a component is treated as a Folder.
         Folder kit = parent as Folder;
         kit.components.Remove(this);
       }
@@ -109,9 +111,9 @@ namespace VelbeTro {
         pln = parent as PlantNode;
       } else {
         Component com = parent as Component;
-        // Unlike RemoveFromFQ, a grandparent that is not a plant is not checked, so pln can be
-        // null here.
+        // As in RemoveFromFQ, a grandparent that is not a plant means the component is in no frame.
         pln = com.parent as PlantNode;
+        if (pln == null) { return false; }
       }
       if (pln.fq == null) { return false; }
       foreach (TfFrame ff in pln.fq) {

@@ -110,6 +110,8 @@ namespace SeldeVia
 
                             using (BlockReference acBlkRef = new BlockReference(InsPoint, BlkId))
                             {
+                                acBlkRef.ScaleFactors = new Scale3d(XScale, YScale, ZScale);
+                                acBlkRef.Rotation = Rotation;
                                 Blk.ObjectId = acBlkTblRec.AppendEntity(acBlkRef);
                                 // Must follow AppendEntity so the transaction tracks the new
                                 // reference before attributes are added to it.

@@ -11,7 +11,8 @@
 //   LINE layer x1 y1 z1 x2 y2 z2
 //   TEXT layer x y z height text
 //   ATTDEF layer x y z height tag prompt default [INVISIBLE] [CONSTANT]
-//   INSERT layer block x y z                a block reference
+//   INSERT layer block x y z [sx sy sz rotation]   a block reference; scale 1 and rotation 0
+//                                           (radians) unless given
 //   ATTRIB layer x y z height tag text [INVISIBLE]   an attribute of the INSERT line above it
 //   XDATA 1001 app 1071 7 1010 x y z ...    extended data of the entity line above it: code and
 //                                           value pairs; codes 1010-1039 take a point (x y z),
@@ -95,6 +96,11 @@ namespace Teigha.DatabaseServices
                             break;
                         case "INSERT":
                             last = insert = (BlockReference)Append(db, space, t[1], new BlockReference(Point(t, 3), Block(db, t[2]).ObjectId));
+                            if (t.Count > 9)
+                            {
+                                insert.ScaleFactors = new Scale3d(Number(t[6]), Number(t[7]), Number(t[8]));
+                                insert.Rotation = Number(t[9]);
+                            }
                             break;
                         case "ATTRIB":
                             AttributeReference attribute = new AttributeReference
@@ -173,6 +179,8 @@ namespace Teigha.DatabaseServices
                     break;
                 case BlockReference r:
                     sb.Append("INSERT ").Append(layer).Append(' ').Append(Quote(r.Name)).Append(' ').Append(Point(r.Position));
+                    if (!r.ScaleFactors.Equals(new Scale3d(1, 1, 1)) || r.Rotation != 0)
+                        sb.Append(' ').Append(Point(new Point3d(r.ScaleFactors.X, r.ScaleFactors.Y, r.ScaleFactors.Z))).Append(' ').Append(r.Rotation.ToString("R", Inv));
                     break;
             }
             sb.Append('\n');

@@ -262,6 +262,8 @@ namespace Teigha.DatabaseServices
         }
 
         public Point3d Position { get; set; }
+        public Scale3d ScaleFactors { get; set; } = new Scale3d(1, 1, 1);
+        public double Rotation { get; set; }
         public ObjectId BlockTableRecord { get; set; }
         public AttributeCollection AttributeCollection { get; private set; }
         internal override RXClass Class => InsertClass;
@@ -269,8 +271,12 @@ namespace Teigha.DatabaseServices
         internal BlockTableRecord Definition => (BlockTableRecord)BlockTableRecord.Open(true);
         public string Name => Definition.Name;
 
-        /// <summary>Carries the block's own coordinates (around its origin) to the insertion point.</summary>
-        public Matrix3d BlockTransform => Matrix3d.Displacement(Position - Definition.Origin);
+        /// <summary>
+        /// Carries the block's own coordinates (around its origin), scaled and rotated, to the
+        /// insertion point.
+        /// </summary>
+        public Matrix3d BlockTransform => Matrix3d.Displacement(Position - Point3d.Origin)
+            * Matrix3d.ScalingAndRotation(ScaleFactors, Rotation) * Matrix3d.Displacement(Point3d.Origin - Definition.Origin);
 
         public override Extents3d GeometricExtents
         {
@@ -283,8 +289,9 @@ namespace Teigha.DatabaseServices
                 foreach (Entity e in Definition.Entities.Where(e => !(e is AttributeDefinition)))
                 {
                     Extents3d inner = e.GeometricExtents;
-                    points.Add(inner.MinPoint.TransformBy(transform));
-                    points.Add(inner.MaxPoint.TransformBy(transform));
+                    foreach (Point3d corner in new[] { inner.MinPoint, inner.MaxPoint,
+                        new Point3d(inner.MinPoint.X, inner.MaxPoint.Y, inner.MinPoint.Z), new Point3d(inner.MaxPoint.X, inner.MinPoint.Y, inner.MaxPoint.Z) })
+                        points.Add(corner.TransformBy(transform));
                 }
                 foreach (Extents3d shown in AttributeCollection.Items.Where(a => !a.Invisible).Select(a => a.GeometricExtents))
                     points.AddRange(new[] { shown.MinPoint, shown.MaxPoint });

@@ -21,6 +21,14 @@ namespace Teigha.Geometry
         public static Vector3d operator /(Vector3d v, double d) => new Vector3d(v.X / d, v.Y / d, v.Z / d);
     }
 
+    public struct Scale3d
+    {
+        public Scale3d(double x, double y, double z) { X = x; Y = y; Z = z; }
+        public double X { get; }
+        public double Y { get; }
+        public double Z { get; }
+    }
+
     public struct Point3d : IEquatable<Point3d>
     {
         public Point3d(double x, double y, double z) { X = x; Y = y; Z = z; }
@@ -50,6 +58,10 @@ namespace Teigha.Geometry
 
         public static Matrix3d Displacement(Vector3d v) =>
             new Matrix3d(new double[] { 1, 0, 0, v.X, 0, 1, 0, v.Y, 0, 0, 1, v.Z });
+
+        /// <summary>Scales along the axes, then turns by angle (radians) around Z, both about the origin.</summary>
+        internal static Matrix3d ScalingAndRotation(Scale3d s, double angle) =>
+            new Matrix3d(new double[] { Math.Cos(angle) * s.X, -Math.Sin(angle) * s.Y, 0, 0, Math.Sin(angle) * s.X, Math.Cos(angle) * s.Y, 0, 0, 0, 0, s.Z, 0 });
 
         private double At(int i) => m != null ? m[i] : (i == 0 || i == 5 || i == 10 ? 1 : 0);
 

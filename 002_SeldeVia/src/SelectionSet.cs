@@ -155,7 +155,7 @@ namespace SeldeVia
                         IntData = Convert.ToInt32(dt);
                     else if (SybType.Equals(typeof(Double)))
                     {
-                        Convert.ToDouble(dt);
+                        IntData = Convert.ToInt32(Convert.ToDouble(dt));
                     }
                     else if (SybType.Equals(typeof(string)))
                         StrData = dt.ToString();

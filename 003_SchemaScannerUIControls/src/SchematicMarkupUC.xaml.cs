@@ -140,7 +140,7 @@ public partial class SchematicMarkupUC : UserControl
     /// <summary>
     /// Identifies the <see cref="ItemPointToMMRatio"/> property.
     /// </summary>
-    public static readonly DependencyProperty ItemPointToMMRatioProperty = DependencyProperty.Register(nameof(ItemPointToMMRatio), typeof(double), typeof(SchematicMarkupUC), new PropertyMetadata(1.0d), ItemPointToMMRatio_Validate);
+    public static readonly DependencyProperty ItemPointToMMRatioProperty = DependencyProperty.Register(nameof(ItemPointToMMRatio), typeof(double), typeof(SchematicMarkupUC), new PropertyMetadata(1.0d, ItemPointToMMRatio_PropertyChanged), ItemPointToMMRatio_Validate);
     /// <summary>
     /// Gets or sets the scaling factor, used when calculating <see cref="ScaleX"/> and <see cref="ScaleY"/>, in a ratio to convert <see cref="SchematicMarkupItem"/> to schematic diagram coordinates.  Where 1 mm in a schematic diagrams equals 1 unit in the <see cref="SchematicMarkupItem"/> collection.
     /// </summary>
@@ -157,6 +157,10 @@ public partial class SchematicMarkupUC : UserControl
     }
     private static void ItemPointToMMRatio_PropertyChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
     {
+        if (d is SchematicMarkupUC schematicMarkupUC)
+        {
+            schematicMarkupUC.UpdateScaleFactors();
+        }
     }
 
     /// <summary>
@@ -426,19 +430,23 @@ public partial class SchematicMarkupUC : UserControl
     {
         if (MarkupItemsSource is INotifyCollectionChanged incc)
         {
+            incc.CollectionChanged -= MarkupItemsSource_CollectionChanged;
             incc.CollectionChanged += MarkupItemsSource_CollectionChanged;
         }
-        Loaded -= SchematicMarkupUC_Loaded;
+        if (_markupItemControls.Count == 0)
+            foreach (var item in MarkupItemsSource ?? Enumerable.Empty<SchematicMarkupItem>())
+                AddMarkupItemControl(item);
     }
 
     private void SchematicMarkupUC_Unloaded(object sender, RoutedEventArgs e)
     {
-        Unloaded -= SchematicMarkupUC_Unloaded;
         if (MarkupItemsSource is INotifyCollectionChanged incc)
         {
             incc.CollectionChanged -= MarkupItemsSource_CollectionChanged;
         }
+        var selectedItem = SelectedItem;
         RemoveAllMarkupItemsControls();
+        SelectedItem = selectedItem;
     }
 
     private void MarkupItemsSource_CollectionChanged(object? sender, NotifyCollectionChangedEventArgs e)

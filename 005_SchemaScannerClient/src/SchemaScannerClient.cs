@@ -413,7 +413,7 @@ namespace SchemaScannerClient
             // The proxy's "error" text, when present, becomes the message, and the HTTP status is
             // kept on the exception.
             throw new HttpRequestException(
-                error?.Error ?? $"Proxy request failed with status code {(int)response.StatusCode}.",
+                string.IsNullOrEmpty(error?.Error) ? $"Proxy request failed with status code {(int)response.StatusCode}." : error.Error,
                 inner: null)
             { Data = { ["StatusCode"] = response.StatusCode } };
         }

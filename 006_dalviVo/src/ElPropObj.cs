@@ -38,9 +38,9 @@ namespace dalviVo
         {
 
 
-            // val == valUser is a reference comparison on object, so equal boxed values that are
-            // different instances count as different.
-            if (!UserValueSet() || val == valUser)
+            // Equals compares by value, so equal boxed values that are
+            // different instances count as equal.
+            if (!UserValueSet() || Equals(val, valUser))
                 valState = TValState.valOk;
             else
                 if (val != userValueNone)

@@ -111,14 +111,14 @@ public class PropertyTests
     }
 
     [Fact]
-    public void ObjectValuesCompareByReference()
+    public void ObjectValuesCompareByValue()
     {
         var prop = new Obj { valUser = 5, computed = 5 };
         prop.calc(new TCalcData());
-        Assert.Equal(TValState.valCalc, prop.ValState);
-        prop.computed = prop.valUser;
-        prop.calc(new TCalcData());
         Assert.Equal(TValState.valOk, prop.ValState);
+        prop.computed = 6;
+        prop.calc(new TCalcData());
+        Assert.Equal(TValState.valCalc, prop.ValState);
     }
 
     [Fact]

@@ -17,7 +17,11 @@ public class TVar {
   public bool Add(string val) {
     switch (type) {
       case UdilValType.VT_INT:
-        Int32 ii = Convert.ToInt32(value);
+        Int32 ii = 0;
+        // A stored value that cannot be read as an Int32 counts as 0.
+        try {
+          ii = Convert.ToInt32(value);
+        } catch { }
         // If val cannot be read as an Int32, the stored value stays as it was.
         try {
           ii += Convert.ToInt32(val);
@@ -27,16 +31,16 @@ public class TVar {
 
       case UdilValType.VT_FLOAT:
         string xx = value;
-        // Dots become commas before parsing with the current culture, so both separators are read
-        // the same way.
-        xx = xx.Replace('.', ',');
+        // Dots and commas become the current culture's decimal separator before parsing, so both
+        // separators are read the same way.
+        xx = xx.Replace(',', '.').Replace(".", System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator);
         Double dd = 0;
         try {
           // A stored value that cannot be parsed counts as 0.
           dd = Convert.ToDouble(xx);
         } catch { }
         xx = val;
-        xx = xx.Replace('.', ',');
+        xx = xx.Replace(',', '.').Replace(".", System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator);
         // An unparsable val adds nothing, so the stored number is kept.
         try {
           dd += Convert.ToDouble(xx);

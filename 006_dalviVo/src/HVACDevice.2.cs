@@ -160,8 +160,9 @@ namespace dalviVo
 
 
     /// <summary>
-    /// This class lacks a DataContract attribute, yet its fields are marked DataMember.
+    /// This class carries a DataContract attribute, and its fields are marked DataMember.
     /// </summary>
+    [DataContract(IsReference = true)]
     public class HVACJollyDevice : HVACDevice
     {
         [DataMember]

@@ -7,6 +7,7 @@ namespace dalviVo
     /// A bus device with contacts, sensors and up to two slave actuators, each with its own code
     /// and contacts.
     /// </summary>
+    [DataContract(IsReference = true)]
     public class KnxDevice : KnxItem
     {
         [DataMember] public KnxColPropContact[] contacts;

@@ -369,6 +369,7 @@ public class TUdilRun
             {
                 err = true;
                 errMsg = "Undefined variable";
+                return;
             }
             string sDest = destVar.value;
             if (!inList)
@@ -532,6 +533,7 @@ public class TUdilRun
             {
                 err = true;
                 errMsg = "Undefined variable";
+                return;
             }
 
             cmpValType = cmpVar.type;
@@ -580,6 +582,7 @@ public class TUdilRun
         }
         else if (opc == "CPR")
         {
+            cmpValType = UdilValType.VT_INT;
             cmpVal1 = Convert.ToString(selQty);
             cmpVal2 = par2;
         }
@@ -610,6 +613,7 @@ public class TUdilRun
             {
                 err = true;
                 errMsg = "Undefined variable";
+                return;
             }
 
             TSelCode cd = FindCode(var.value);
@@ -677,6 +681,7 @@ public class TUdilRun
             {
                 err = true;
                 errMsg = "Undefined variable";
+                return;
             }
 
             TSelCode cd2 = FindCode(var2.value);
@@ -742,6 +747,7 @@ public class TUdilRun
             {
                 err = true;
                 errMsg = "Undefined variable";
+                return;
             }
             destVar.value += par2;
         }
@@ -753,6 +759,7 @@ public class TUdilRun
             {
                 err = true;
                 errMsg = "Undefined variable";
+                return;
             }
             destVar.value += srcVar.value;
         }
@@ -763,6 +770,7 @@ public class TUdilRun
             {
                 err = true;
                 errMsg = "Undefined variable";
+                return;
             }
 
             // LDV, LDI, LDF and the E* opcodes work on an RPN stack of doubles. Each binary
@@ -858,6 +866,7 @@ public class TUdilRun
             {
                 err = true;
                 errMsg = "Undefined variable";
+                return;
             }
 
             // Pops the result and stores its default string form into the variable.

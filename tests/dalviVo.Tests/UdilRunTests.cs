@@ -192,6 +192,17 @@ public class UdilRunTests
             "9|MOV|HIT|9|f|9|");
         Assert.Equal("A|B", run.GetVar("K"));
         Assert.Equal("1", run.GetVar("HIT"));
+
+        // A quantity compare after a string compare orders as numbers: the quantity 1 is above 0.
+        var quantity = RunText(
+            "1|DEF|K|STRING||A|f|1|",
+            "2|DEF|HIT|NUM||0|f|2|",
+            "3|CMP|K|A|f|3|",
+            "4|CPR|x|0|f|4|",
+            "5|JGT|7|f|5|",
+            "6|JMP|8|f|6|",
+            "7|MOV|HIT|1|f|7|");
+        Assert.Equal("1", quantity.GetVar("HIT"));
     }
 
     [Fact]
@@ -216,6 +227,8 @@ public class UdilRunTests
         var undefined = RunText("1|DEF|A|NUM||5|f|1|", "2|MOV|B|2|f|2|", "3|MOV|A|3|f|3|");
         Assert.Equal("5", undefined.GetVar("A"));
         Assert.True(undefined.IsRunning());
+        var added = RunText("1|DEF|A|NUM||5|f|1|", "2|ADD|B|2|f|2|", "3|MOV|A|3|f|3|");
+        Assert.Equal("5", added.GetVar("A"));
 
         var division = RunText("1|DEF|A|NUM||5|f|1|", "2|LDI|1|f|2|", "3|LDI|0|f|3|", "4|EDI|f|4|", "5|MOV|A|3|f|5|");
         Assert.Equal("5", division.GetVar("A"));

@@ -40,8 +40,8 @@ namespace soltaRa
         /// The steps must run in this order. The data must be loaded before sheets are laid out,
         /// the sheets must exist before setLanguage, and the language must be set before saving.
         /// The data file is deleted only at the end. Errors from creating or saving set
-        /// m_errorResult but do not stop the run, and true is always returned, so callers must
-        /// check errorResult().
+        /// m_errorResult; one from creating stops the run. True is always returned, so callers
+        /// must check errorResult().
         /// </summary>
         public bool exec(FormProgress fp, int dwgVersion, int language)
         {
@@ -55,6 +55,7 @@ namespace soltaRa
             fp.setLabel(objUtil.GetResourceString("MakeNewDrawing"));
             // The template copy overwrites any existing file at the output path.
             ceateNewDrawing();
+            if (m_errorResult) { return true; }
 
             fp.setProgress(3);
             fp.setLabel(objUtil.GetResourceString("MakeIntro"));
@@ -363,7 +364,7 @@ namespace soltaRa
 
                 // .APPSERVER and .CONTROLLER both fill the single m_AppServer. If the file has
                 // several, later values overwrite earlier ones key by key.
-                if (line.Length > 9 && line.Substring(0, 10) == ".APPSERVER" || line.Length > 11 && line.Substring(0, 11) == ".CONTROLLER")
+                if (line.Length > 9 && line.Substring(0, 10) == ".APPSERVER" || line.Length > 10 && line.Substring(0, 11) == ".CONTROLLER")
                 {
                     devParams = false;
                     prjdParams = false;
@@ -777,8 +778,7 @@ namespace soltaRa
             }
             catch (Exception ex)
             {
-                // The error is reported and flagged, but m_doc stays unset, so the later sheet
-                // steps fail on it.
+                // The error is reported and flagged, and exec stops on it.
                 MessageBox.Show("CreateNewDrawing : " + ex.Message);
                 m_errorResult = true;
             }

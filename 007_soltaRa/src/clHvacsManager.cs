@@ -342,7 +342,7 @@ namespace soltaRa
                     inPrjdSect = true; 
                 }
                 
-                if (line.Length > 5 && line.Substring(0, 5) == ".PLNT")
+                if (line.Length > 4 && line.Substring(0, 5) == ".PLNT")
                 { 
                     inPrjdSect = false; 
                 }                
@@ -1124,6 +1124,12 @@ namespace soltaRa
             fp.setLabel(objUtl.GetResourceString("MakeNewDrawing"));
 
             ceateNewDrawing();
+
+            if (m_errorResult)
+            {
+                deleteDataFile();
+                return true;
+            }
 
             fp.setProgress(3);
             fp.setLabel(objUtl.GetResourceString("MakeIntro"));

@@ -89,6 +89,8 @@ namespace soltaRa
 			fp.setProgress(2);
 			fp.setLabel(utL.GetResourceString("MakeNewDrawing"));
 			ceateNewDrawing();
+			if (m_errorResult)
+				return true;
 
 			fp.setProgress(3);
 			fp.setLabel(utL.GetResourceString("MakeIntro"));
@@ -190,12 +192,12 @@ namespace soltaRa
 					blockPRJD = true;
 				}
 
-				if (line.Length > 5 && line.Substring(0, 5) == ".ECOL") {
+				if (line.Length >= 5 && line.Substring(0, 5) == ".ECOL") {
 					ecol = new clECOL();
 					blockECOL = true;
 					blockPRJD = false;
 				}
-				else if (line.Length > 9 && line.Substring(0, 9) == ".END ECOL") {
+				else if (line.Length >= 9 && line.Substring(0, 9) == ".END ECOL") {
 					m_Ecols.Add(ecol);
 					blockECOL = false;
 				}

@@ -1,4 +1,4 @@
-''' <summary>What stops a conversion: a block that is missing, a drawing that can't be written.</summary>
+''' <summary>What stops a conversion: a block that is missing, a drawing that can't be written or made.</summary>
 Public Class ErrorTests
     Inherits ConverterTest
 
@@ -36,5 +36,17 @@ Public Class ErrorTests
 
         Assert.False(File.Exists(Path.Combine(Destination, "line.DWG")))
         Assert.Equal(2, Directory.GetFiles(Export).Length)
+    End Sub
+
+    <Fact>
+    Public Sub AGeneratorWithoutItsTemplateReportsItAndStops()
+        WriteExport("villa.knx", ".PRJD", "NOME_PROGETTO=Villa")
+        Dim template = Path.Combine(Program, "blocchi", "knxtemplate.dwg")
+        File.Move(template, template & ".away")
+        Try
+            Assert.StartsWith("CreateNewDrawing : ", Assert.Single(Convert(Start())))
+        Finally
+            File.Move(template & ".away", template)
+        End Try
     End Sub
 End Class

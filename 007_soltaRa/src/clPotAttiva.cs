@@ -70,8 +70,8 @@ namespace soltaRa
                 // that record would be lost.
                 if ((s.Length > 6 && s.Substring(0, 6) == ".ECOL ") || (s.Length > 8 && s.Substring(0, 9) == ".END PRJD"))
                 {
-                    // pot_attiva is not reset here, so a block without a POT_ATTIVA line inherits
-                    // the previous block's value.
+                    // pot_attiva is reset with the other fields, so a block without a POT_ATTIVA
+                    // line is not stored.
                     if (ecol != "" && pot_attiva != "0" && pot_attiva != "")
                         m_loadedData.Add(new clPotAttiva_Record(marc, ecol, cav_sigla, ls, pot_attiva));
 
@@ -81,6 +81,7 @@ namespace soltaRa
                     marc = "";
                     ls = "";
                     cav_sigla = false;
+                    pot_attiva = "";
                 }
 
                 if (s.Length > 10 && s.Substring(0, 10) == "MARCATURA=")

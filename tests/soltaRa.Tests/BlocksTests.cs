@@ -6,8 +6,8 @@ public class BlocksTests : SoltaRaTest
     [Fact]
     public void LabelsEachCircuitBlockWithTheActivePowerOfItsCircuit()
     {
-        // Q2's power is 0 and Q3's block ends at .END PRJD.
-        File.WriteAllText(At("plan.elu"), ".PRJD plan\n.ECOL 1\nMARCATURA=Q1\nPOT_ATTIVA=2.2\n.ECOL 2\nMARCATURA=Q2\nCAV_SIGLA=W2\nPOT_ATTIVA=0\n.ECOL 3\nMARCATURA=Q3\nPOT_ATTIVA=5.5\n.END PRJD\n");
+        // Q2's first block has no power of its own and its second a power of 0; Q3's block ends at .END PRJD.
+        File.WriteAllText(At("plan.elu"), ".PRJD plan\n.ECOL 1\nMARCATURA=Q1\nPOT_ATTIVA=2.2\n.ECOL 2\nMARCATURA=Q2\nCAV_SIGLA=W2\n.ECOL 4\nMARCATURA=Q2\nPOT_ATTIVA=0\n.ECOL 3\nMARCATURA=Q3\nPOT_ATTIVA=5.5\n.END PRJD\n");
         Open("elu.dwg");
         var sheets = new clSheetsManager(App, Utility.getBlocks(App), SheetManagerType.Elu, false, true, 0);
 

@@ -211,7 +211,7 @@ namespace soltaRa
                     int index;
                     string first = string.Empty;
 
-                    if (line.Length > 0)
+                    if (line.TrimStart(' ').Length > 0)
                     {
                         // Lines starting with '[' (section headers) or '#' (comments) are skipped.
                         // Blank lines leave first empty and pass through, but they hold no '=' and
@@ -226,11 +226,11 @@ namespace soltaRa
                         if (index > -1)
                         {
                             // Keys are stored upper-case, so lookups ignore case. A duplicate key
-                            // makes Add throw, and the whole load fails.
+                            // keeps the last value read.
                             string key = line.Substring(0, index).ToUpper();
                             string val = line.Substring(index + 1);
 
-                            m_ResourceStrings.Add (key, val);
+                            m_ResourceStrings[key] = val;
                         }
                     }
                 }

@@ -228,14 +228,12 @@ namespace soltaRa
             while (dFile.Peek() >= 0)
             {
                 dataLine = dFile.ReadLine();
-                // ".PRJD" may be the whole line (length 5 passes the > 4 test). ".PLNT" needs at
-                // least one more character (> 5), so a line holding exactly ".PLNT" does not end
-                // the block.
+                // ".PRJD" and ".PLNT" may be the whole line (length 5 passes the > 4 test).
                 if (dataLine.Length > 4 && dataLine.Substring(0, 5) == ".PRJD")
                 {
                     validData = true;
                 }
-                if (dataLine.Length > 5 && dataLine.Substring(0, 5) == ".PLNT")
+                if (dataLine.Length > 4 && dataLine.Substring(0, 5) == ".PLNT")
                 {
                     validData = false;
                 }
@@ -687,6 +685,7 @@ namespace soltaRa
             {
                 System.Windows.Forms.MessageBox.Show("CreateNewDrawing : " + ex.Message);
                 m_errorResult = true;
+                return false;
             }
             return true;
         }
@@ -1410,7 +1409,10 @@ namespace soltaRa
             // Crea nuovo disegno
             fp.setProgress(2);
             fp.setLabel(objUtil.GetResourceString("MakeNewDrawing"));
-            ceateNewDrawing();
+            if (!ceateNewDrawing())
+            {
+                return false;
+            }
 
             // Tavole iniziali
             fp.setProgress(3);
@@ -1491,9 +1493,13 @@ namespace soltaRa
 
 
             // Typical sheets continue on the current row after the last section, without a row
-            // change.
+            // change; with no section they start on the row below the intro sheets.
             fp.setProgress(4);
             fp.setLabel(objUtil.GetResourceString("MakeTip"));
+            if (m_currentY > m_baseY)
+            {
+                setToNextRowSheet();
+            }
             ceateTipicSheets();
 
             fp.setProgress(5);

@@ -272,7 +272,7 @@ namespace soltaRa
                     // because the name fields are the same
                     isPRJD = true;
                 }
-                if (actualLine.Length > 5 && actualLine.Substring(0, 5) == @".PLNT")
+                if (actualLine.Length > 4 && actualLine.Substring(0, 5) == @".PLNT")
                 {
                     // this variable is used to disambiguate the SIGLA assignments 
                     // because the name fields are the same
@@ -562,8 +562,8 @@ namespace soltaRa
             }
             catch (Exception ex)
             {
-                // A failure here only sets m_errorResult. The method still returns true and exec
-                // goes on with the later steps, so callers must check errorResult().
+                // A failure here sets m_errorResult. The method still returns true, exec stops
+                // before the later steps, and callers must check errorResult().
                 MessageBox.Show("CreateNewDrawing : " + ex.Message);
                 m_errorResult = true;
             }
@@ -1173,6 +1173,7 @@ namespace soltaRa
             fp.setProgress(2);
             fp.setLabel(objUtil.GetResourceString("MakeNewDrawing"));
             ceateNewDrawing();
+            if (m_errorResult) { return true; }
             // Create All the Intro Sheets
             fp.setProgress(3);
             fp.setLabel(objUtil.GetResourceString("MakeIntro"));

@@ -59,12 +59,12 @@ namespace soltaRa
                                         if (!primaRiga)
                                         {
 
-                                            key = reader.GetString(0);
+                                            key = reader.GetValue(0)?.ToString();
 
-                                            language = reader.GetString(languageColumn);
+                                            language = reader.GetValue(languageColumn)?.ToString();
                                             // The fallback text is taken from the second to last
                                             // column of each row.
-                                            languageDefaults = reader.GetString(reader.FieldCount -2);
+                                            languageDefaults = reader.GetValue(reader.FieldCount -2)?.ToString();
 
                                             //se la stringa della lingua non esiste metto stringa vuota
                                             if (language == null)
@@ -72,10 +72,9 @@ namespace soltaRa
                                                 language = "";
                                             }
 
-                                            // Rows without a key are ignored. A duplicate key
-                                            // throws inside Add, and the catch then stops reading
-                                            // the rest of the sheet silently.
-                                            if (key != null)
+                                            // Rows without a key are ignored. For a duplicate key
+                                            // the first row is kept and later ones are skipped.
+                                            if (key != null && !m_XlsxData.ContainsKey(key))
                                             { 
                                                 m_XlsxData.Add(key, language);
                                                 m_XlsxDataDefaults.Add(key, languageDefaults);

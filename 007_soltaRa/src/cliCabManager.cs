@@ -195,7 +195,7 @@ namespace soltaRa
                         // the name keeps the trailing space before the description attribute,
                         // which is still valid XML.
                         if (content == "") pos = str.Length-1;
-                        strOut += str.Substring(1, pos).ToLower() + " description=\"" + content + "\"";
+                        strOut += str.Substring(1, pos).ToLower() + " description=\"" + System.Security.SecurityElement.Escape(content) + "\"";
                     }
                     // The very first dotted line of the file has nothing before it to close.
                     if (lineNum > 0) strOut = ">" + strOut;
@@ -208,7 +208,7 @@ namespace soltaRa
                     {
                         string s1 = str.Substring(0, pos + 1);
                         string s2 = str.Substring(pos + 1);
-                        strOut = s1 + "\"" + s2 + "\"";
+                        strOut = s1 + "\"" + System.Security.SecurityElement.Escape(s2) + "\"";
                     }
                 }
                 fs.WriteLine(strOut);
@@ -285,8 +285,8 @@ namespace soltaRa
 
         /// <summary>
         /// Points that differ on only one axis get a single straight line. Otherwise the link is an
-        /// L shape: up at the smaller X, then across at the larger Y. From (0,0) to (20,-10), it
-        /// draws (0,-10)-(0,0) and then (0,0)-(20,0).
+        /// L shape: along Y at the first point's X, then across at the second point's Y. From (0,0)
+        /// to (20,-10), it draws (0,0)-(0,-10) and then (0,-10)-(20,-10).
         /// </summary>
         private void createConnection(double[] pt1, double[] pt2)
         {
@@ -302,8 +302,8 @@ namespace soltaRa
             }
             if ((pt1[0] != pt2[0]) && (pt1[1] != pt2[1]))
             {
-                m_doc.ModelSpace.AddLine(CVArrToPoint(new double[] { minX, minY, 0 }), CVArrToPoint(new double[] { minX, maxY, 0 }));
-                m_doc.ModelSpace.AddLine(CVArrToPoint(new double[] { minX, maxY, 0 }), CVArrToPoint(new double[] { maxX, maxY, 0 }));
+                m_doc.ModelSpace.AddLine(CVArrToPoint(new double[] { pt1[0], pt1[1], 0 }), CVArrToPoint(new double[] { pt1[0], pt2[1], 0 }));
+                m_doc.ModelSpace.AddLine(CVArrToPoint(new double[] { pt1[0], pt2[1], 0 }), CVArrToPoint(new double[] { pt2[0], pt2[1], 0 }));
             }
         }
 
@@ -442,12 +442,15 @@ namespace soltaRa
                                 createConnection(GetOutPoint(sGrandson, ptAttach5), ptAttach6);
                                 CompileAttributes(blkRef, nfiglio5.FirstChild.Name, nfiglio5.FirstChild, objUtil);
 
-                                fname = xmlDir + "iCab" + nfiglio5.FirstChild.FirstChild.Name + ".dwg";
-                                ptOut3[0] = ptAttach6[0];
-                                ptOut3[1] = ptAttach6[1] + m_blocksData[nfiglio5.FirstChild.FirstChild.Name].dispY;
-                                blkRef = m_doc.ModelSpace.InsertBlock(CVArrToPoint(ptOut3), fname, 1, 1, 1);
-                                createConnection(GetOutPoint(nfiglio5.FirstChild.Name, ptAttach6), ptOut3);
-                                CompileAttributes(blkRef, nfiglio5.FirstChild.FirstChild.Name, nfiglio5.FirstChild.FirstChild, objUtil);
+                                if (nfiglio5.FirstChild.FirstChild != null)
+                                {
+                                    fname = xmlDir + "iCab" + nfiglio5.FirstChild.FirstChild.Name + ".dwg";
+                                    ptOut3[0] = ptAttach6[0];
+                                    ptOut3[1] = ptAttach6[1] + m_blocksData[nfiglio5.FirstChild.FirstChild.Name].dispY;
+                                    blkRef = m_doc.ModelSpace.InsertBlock(CVArrToPoint(ptOut3), fname, 1, 1, 1);
+                                    createConnection(GetOutPoint(nfiglio5.FirstChild.Name, ptAttach6), ptOut3);
+                                    CompileAttributes(blkRef, nfiglio5.FirstChild.FirstChild.Name, nfiglio5.FirstChild.FirstChild, objUtil);
+                                }
                             }
                             ptAttach5[0] = ptAttach5[0] + m_blocksData[sGrandson].dispX;
                             // maxOffset holds the rightmost X reached so far. The next first-level
@@ -457,9 +460,9 @@ namespace soltaRa
                             // While it is below the child count, the next sibling stays on the
                             // same row. Otherwise the next child of nfiglio3 starts below the
                             // lowest block drawn.
-                            if (iPipe < (nfiglio5.ChildNodes.Count)) ptAttach5[1] = currentStickOff;
+                            if (iPipe < (nfiglio4.ChildNodes.Count)) ptAttach5[1] = currentStickOff;
                             else
-                            { if ((iPipe == nfiglio4.ChildNodes.Count) && (ptOut3[1] > 0)) ptAttach3[1] = ptOut3[1] + m_blocksData[nfiglio5.FirstChild.FirstChild.Name].dispY;
+                            { if ((iPipe == nfiglio4.ChildNodes.Count) && (ptOut3[1] != 0)) ptAttach3[1] = ptOut3[1] + m_blocksData[nfiglio5.FirstChild.FirstChild.Name].dispY;
                               else ptAttach3[1] = ptAttach5[1] + m_blocksData[sGrandson].dispY;
                             }
                             iPipe++;
@@ -519,6 +522,7 @@ namespace soltaRa
             fp.setProgress(2);
             fp.setLabel(objUtil.GetResourceString("MakeNewDrawing"));
             ceateNewDrawing();
+            if (m_errorResult) { deleteDataFile(); return true; }
             fp.setProgress(3);
             fp.setLabel(objUtil.GetResourceString("MakeIntro"));
             ceateIntroSheets();

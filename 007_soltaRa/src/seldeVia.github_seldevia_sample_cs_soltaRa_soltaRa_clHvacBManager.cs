@@ -78,8 +78,8 @@ namespace soltaRa
 		/// <summary>
 		/// The order of steps matters. Connections need m_Sheets from ceateSchSheets, and the
 		/// IN/OUT attributes placed with the items need the sheet indexes stored by
-		/// connectScheetItems. Failures in creating or saving only set errorResult and the method
-		/// still returns true, so callers must check errorResult.
+		/// connectScheetItems. Failures in creating or saving set errorResult, one in creating
+		/// also stops the run, and the method still returns true, so callers must check errorResult.
 		/// </summary>
 		public bool exec(FormProgress fp, int dwgVersion, int language)
 		{
@@ -90,6 +90,11 @@ namespace soltaRa
 			fp.setProgress(1);
 			fp.setLabel(objList.GetResourceString("MakeNewDrawing"));
 			ceateNewDrawing();
+			if (this.m_errorResult)
+			{
+				deleteDataFile();
+				return true;
+			}
 			fp.setProgress(2);
 			fp.setLabel(objList.GetResourceString("MakeSheets"));
 			ceateSchSheets();

@@ -438,7 +438,7 @@ namespace alritixStartPage
             double result = GetValue(value);
             // With a zero factor the forward mapping cannot be inverted, so 0 is returned.
             if (Factor != 0.0)
-                return (result - PostOffset) / Factor + PreOffset;
+                return (result - PostOffset) / Factor - PreOffset;
             return 0.0;
         }
 

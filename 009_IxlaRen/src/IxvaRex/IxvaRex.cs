@@ -347,6 +347,8 @@ namespace IxvaRex
                     }
                     else
                     {
+                        sw.Close();
+                        File.Delete(localUpdateList);
                         return false;
                     }
                 }

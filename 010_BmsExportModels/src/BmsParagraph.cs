@@ -157,7 +157,6 @@ public class BmsParagraph : BmsObject, IBmsSection
         // Starts as not a duplicate; the checks below decide whether a new id is needed.
         bool duplicate = false;
 
-        // issue #1490 empty string
         if (!String.IsNullOrEmpty(bmsUserPointList.Id))
         {
             // Only point lists directly under this paragraph are compared, so ids are unique per

@@ -1,6 +1,6 @@
 namespace IxlaRen.Tests;
 
-/// <summary>Job 1: IxlaRen.exe appCode channel country appVer asks the server, downloads and installs.</summary>
+/// <summary>IxlaRen.exe appCode channel country appVer asks the server, downloads and installs.</summary>
 public class CheckModeTests : UpdaterTest
 {
     const string IPI = "zallanex electric s.p.a./i-project/6.0", EPB = "zallanex electric/ecostruxurepowerbuild_annapurna/1.0";

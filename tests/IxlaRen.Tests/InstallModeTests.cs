@@ -2,7 +2,7 @@ using System.Diagnostics;
 
 namespace IxlaRen.Tests;
 
-/// <summary>Job 2: with %TEMP%\IxlaRen\updates.mft present IxlaRen installs the packages it lists.</summary>
+/// <summary>With %TEMP%\IxlaRen\updates.mft present IxlaRen installs the packages it lists.</summary>
 public class InstallModeTests : UpdaterTest
 {
     const string EXI = "zallanex electric s.p.a./pelnovia/6.0", EPD = "zallanex electric/ecostruxurepowerdesign_annapurna/1.0";

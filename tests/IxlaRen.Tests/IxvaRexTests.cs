@@ -4,7 +4,7 @@ using Newtonsoft.Json;
 
 namespace IxlaRen.Tests;
 
-/// <summary>Job 3: IxvaRex as the suite's programs call it.</summary>
+/// <summary>IxvaRex as the suite's programs call it.</summary>
 public class IxvaRexTests : UpdaterTest
 {
     const string EPD = "zallanex electric/ecostruxurepowerdesign_annapurna/1.0";

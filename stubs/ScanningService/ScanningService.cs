@@ -1,4 +1,4 @@
-// Stand-in for the scanning service that SLDDigitalizer (005_SchemaScannerClient) uploads to; the
+// Stand-in for the scanning service that SLDDigitalizer (SchemaScannerClient) uploads to; the
 // real one can't be had. It listens on 127.0.0.1, refuses a request whose X-HMAC-Signature,
 // X-HMAC-Timestamp or X-Request-Nonce doesn't hold against the shared secret, takes the multipart
 // upload, reports the run's status and serves its result. It recognises no symbols: the result is

@@ -1,5 +1,5 @@
 // Plain stand-in for the Teigha drawing SDK, which no package registry serves. It is not the SDK:
-// it holds only the types and members that 002_SeldeVia calls (namespaces Teigha.Runtime,
+// it holds only the types and members that SeldeVia calls (namespaces Teigha.Runtime,
 // Teigha.DatabaseServices, Teigha.Geometry, Teigha.GraphicsInterface, Teigha.Colors and
 // Teigha.Export_Import) and does their work plainly:
 // - an in-memory drawing database: layer, block, registered-application and viewport tables; block

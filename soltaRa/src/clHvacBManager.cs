@@ -138,21 +138,21 @@ namespace soltaRa
 			// &&.
 			if (this.m_sheetNumber == 2 & isIntroSheet)
 			{
-				this.m_currentX = this.m_currentX + 450;
+				this.m_currentX = this.m_currentX + m_sheetsDistanceX;
 			}
 			else if (this.m_sheetNumber == 3)
 			{
-				this.m_currentX = 16;
-				this.m_currentY = this.m_currentY - 330;
+				this.m_currentX = m_baseX;
+				this.m_currentY = this.m_currentY - m_sheetsDistanceY;
 			}
 			else if (this.m_sheetNumber > 5 & (this.m_sheetNumber - 2) % 5 == 1)
 			{
-				this.m_currentX = 16;
-				this.m_currentY = this.m_currentY - 330;
+				this.m_currentX = m_baseX;
+				this.m_currentY = this.m_currentY - m_sheetsDistanceY;
 			}
 			else
 			{
-				this.m_currentX = this.m_currentX + 450;
+				this.m_currentX = this.m_currentX + m_sheetsDistanceX;
 			}
 			return true;
 		}

@@ -174,9 +174,7 @@ namespace soltaRa
         // Imposta il foglio alla riga successiva dove iniziare a ridisegnare
         private bool setToNextRowSheet()
         {
-            // Must stay equal to m_baseX - m_sheetsDistanceX. If either constant changes, this
-            // value has to follow.
-            m_currentX = -434.0;
+            m_currentX = m_baseX - m_sheetsDistanceX;
             m_currentY -= m_sheetsDistanceY;
             return true;
         }

@@ -65,8 +65,6 @@ namespace SeldeVia
 
             BlockInsert Blk = new BlockInsert();
 
-            Boolean Hagyat = false;
-
             BlockLayer = System.IO.Path.GetFileNameWithoutExtension(BlockName);
 
 
@@ -142,7 +140,6 @@ namespace SeldeVia
                                                     acAttRef.TextString = AttDef.TextString;
                                                     acBlkRef.AttributeCollection.AppendAttribute(acAttRef);
                                                     AcTransaction.AddNewlyCreatedDBObject(acAttRef, true);
-                                                    Hagyat = true;
                                                 }
                                             }
                                         }

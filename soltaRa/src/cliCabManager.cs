@@ -291,11 +291,6 @@ namespace soltaRa
         private void createConnection(double[] pt1, double[] pt2)
         {
             if (pt1[0]==pt2[0] && pt1[1]==pt2[1]) return;
-            double minY, minX, maxY, maxX;
-            if (pt1[0] < pt2[0]) minX = pt1[0]; else minX = pt2[0];
-            if (pt1[1] < pt2[1]) minY = pt1[1]; else minY = pt2[1];
-            if (pt1[0] < pt2[0]) maxX = pt2[0]; else maxX = pt1[0];
-            if (pt1[1] < pt2[1]) maxY = pt2[1]; else maxY = pt1[1];
             if (pt1[0] == pt2[0] || pt1[1] == pt2[1])
             {
                 m_doc.ModelSpace.AddLine(CVArrToPoint(new double[] { pt1[0], pt1[1], 0 }), CVArrToPoint(new double[] { pt2[0], pt2[1], 0 }));

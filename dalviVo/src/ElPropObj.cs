@@ -38,8 +38,8 @@ namespace dalviVo
         {
 
 
-            // Equals compares by value, so equal boxed values that are
-            // different instances count as equal.
+            // Equals compares by value, so equal boxed values that are different instances count
+            // as equal.
             if (!UserValueSet() || Equals(val, valUser))
                 valState = TValState.valOk;
             else

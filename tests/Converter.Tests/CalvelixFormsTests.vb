@@ -82,9 +82,20 @@ Public Class CalvelixFormsTests
         Dim line = Inserts("line.DWG")
         Assert.Equal(2, line.Count)
         Assert.Equal("BLOC1 160 225 DESCRIZIONE0=C1", line(0))
-        Assert.StartsWith("att_tav_sb_mt 0 0 IMPIANTO=Demo IMPIANTO2= PROGETTO=Demo ", line(1))
+        Assert.StartsWith("att_tav_sb_mt 0 0 IMPIANTO=Demo IMPIANTO2= PROGETTO= ", line(1))
         Assert.EndsWith(" FILE=line.DWG DI=1 KV_IMP= NEUTRO= ICC_IMP= FREQ= NUMFOG=1 NUMFOGSEG=--", line(1))
         Assert.Equal(1, Pages("line").Count)
+    End Sub
+
+    <Fact>
+    Public Sub TheSecondFileOfAKindIsDrawnWholeByTheSameForm()
+        For Each name In {"a.mtb", "b.mtb"}
+            WriteExport(name, ".PRJD", "NOME_PROGETTO=Demo", ".END PRJD", ".ECAB", "MARCATURA=C1", ".END ECAB")
+        Next
+
+        Assert.Empty(Convert(Start()))
+
+        Assert.All({"a", "b"}, Sub(name) Assert.Equal({"BLOC1", "att_tav_sb_mt"}, Inserts(name & ".DWG").Select(Function(b) b.Split(" "c)(0))))
     End Sub
 
     <Fact>

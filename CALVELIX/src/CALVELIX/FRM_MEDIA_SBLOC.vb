@@ -7,9 +7,9 @@ Imports soltaRa
 Namespace CALVELIX
 Friend Class FRM_MEDIA_SBLOC
     ''' <summary>
-    ''' Flags for levels 1 to 6. Index 0 takes blank rows, because Val of an empty string is 0.
+    ''' Flags for levels 1 to 7. Index 0 takes blank rows, because Val of an empty string is 0.
     ''' </summary>
-    Dim LivelloUsato(6) As Boolean
+    Dim LivelloUsato(7) As Boolean
     Dim Righelista2 As Integer = 1000
     Dim Colonnelista2 As Integer = 50
     ''' <summary>
@@ -55,7 +55,7 @@ Friend Class FRM_MEDIA_SBLOC
         If InStr(LineaInput, "IP=") <> 0 Then list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|Q_IP")
 
 
-        If InStr(LineaInput, "PROGETTO=") <> 0 Then list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|PROGETTO")
+        If InStr(LineaInput, "PROGETTO=") <> 0 And InStr(LineaInput, "NOME_PROGETTO=") = 0 Then list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|PROGETTO")
         If InStr(LineaInput, "ARCHIVIO=") <> 0 Then list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|ARCHIVIO")
         If InStr(LineaInput, "DISEGNATORE=") <> 0 Then list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|DISEGNATORE")
         If InStr(LineaInput, "REVISIONE=") <> 0 Then list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|REVISIONE")
@@ -68,8 +68,8 @@ Friend Class FRM_MEDIA_SBLOC
     End Sub
     Sub PLNT1(ByRef LineaInput As String)
         If InStr(LineaInput, "MARCATURA=") <> 0 Then List1.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|DESCRIZIONE0")
-        ' A '.END ECAB' line also contains '.ECAB'. It therefore adds both items to List1 and
-        ' increments New_blocco.
+        ' '.END ECAB' does not contain '.ECAB', because a space precedes the E, so each marker
+        ' line adds one item and only '.ECAB' increments New_blocco.
         If InStr(LineaInput, ".END ECAB") <> 0 Then List1.Items.Add(".END ECAB")
         If InStr(LineaInput, ".ECAB") <> 0 Then List1.Items.Add(".ECAB") : New_blocco = New_blocco + 1
 
@@ -152,6 +152,9 @@ Friend Class FRM_MEDIA_SBLOC
         Inizio = 0
 
         Elabora_lista_sch_bloc_mt()
+        If Interrompi = 1 Then
+            Exit Sub
+        End If
         Dim Indice As Short
         For Indice = 1 To Righelista2
             ' A level-7 row shows a warning but does not stop the run.
@@ -250,10 +253,10 @@ Friend Class FRM_MEDIA_SBLOC
         TypeCode(2) = 66
         DataValue(2) = 1
 
-        FilterType = Nothing
-        FilterData = Nothing
-        Array.Copy(TypeCode, FilterType, 2)
-        Array.Copy(DataValue, FilterData, 2)
+        FilterType = New Short(2) {}
+        FilterData = New Object(2) {}
+        Array.Copy(TypeCode, FilterType, 3)
+        Array.Copy(DataValue, FilterData, 3)
 
 
         SSobject.Select(CType(0, SelectionSetType), Nothing, Nothing, FilterType, FilterData)
@@ -289,6 +292,8 @@ fine:
         ' Reached on a save error or when NomefileSALVA is empty. Premoelabora reads this flag
         ' after an interrupted run.
         INTELLICAD_ATTIVO = False
+        erroririscontrati = 1
+        Call scrivologerrrorielab("Errore generico rielaborare file:" & nomef)
     End Sub
     Sub Inserisci_blocchi1()
 
@@ -312,6 +317,7 @@ fine:
         base = Math.Abs(625 / numerorigaBlocchiMT)
         ProgressBar2.Width = Math.Abs(numerorigaBlocchiMT * base)
         ProgressBar2.Maximum = numerorigaBlocchiMT
+        ProgressBar2.Value = 0
         For Indice3 = 1 To numerorigaBlocchiMT
             MontanteR = 0
             x0 = (450 * Val(COLx))
@@ -434,9 +440,9 @@ fine:
             ImpostaAttributi1(valore, Etichetta, blockRefObj, Indice)
         Next
 
-        ' This always makes three copies 450 units apart, one sheet width each, whatever number of
-        ' sheets was used.
-        blockRefObj.ArrayRectangular(1, 3, 1, 0, 450, 2)
+        ' This makes one copy per sheet used, never fewer than three, 450 units apart, one sheet
+        ' width each.
+        blockRefObj.ArrayRectangular(1, Math.Max(3, Prog_layer), 1, 0, 450, 2)
 
         x = x0 + 10
         y = y0 - 15
@@ -451,7 +457,7 @@ fine:
         Documento = ObjIntellicad.ActiveDocument
         If FrmInizio.ChkLogo.Checked Then
             blockRefObj = ObjIntellicad.ActiveDocument.ModelSpace.InsertBlock(insPt, BlkName, 1, 1, 1, 0)
-            blockRefObj.ArrayRectangular(1, 3, 1, 0, 450, 2)
+            blockRefObj.ArrayRectangular(1, Math.Max(3, Prog_layer), 1, 0, 450, 2)
             SpegniLayer("CARTIGLIO_LOGO", False)
 
         End If
@@ -528,12 +534,12 @@ fine:
         blockRefObj = ObjIntellicad.ActiveDocument.ModelSpace.InsertBlock(insPt, BlkName, 1, 1, 1, 0)
         blockRefObj.Layer = "INTERRUTTORI"
         For Indice = 4 To Colonnelista2
-            ' Attributes are read from column 4 up to the first empty cell, split at the first
+            ' Attributes are read from column 4 up to the first empty cell, split at the last
             ' '='.
             If ListacolBlocchiMT(Indice3, Indice) <> "" Then
                 If InStr(ListacolBlocchiMT(Indice3, Indice), "=") <> 0 Then
-                    valore(Indice) = Mid(ListacolBlocchiMT(Indice3, Indice), 1, InStr(ListacolBlocchiMT(Indice3, Indice), "=") - 1)
-                    Etichetta(Indice) = Mid(ListacolBlocchiMT(Indice3, Indice), InStr(ListacolBlocchiMT(Indice3, Indice), "=") + 1)
+                    valore(Indice) = Mid(ListacolBlocchiMT(Indice3, Indice), 1, InStrRev(ListacolBlocchiMT(Indice3, Indice), "=") - 1)
+                    Etichetta(Indice) = Mid(ListacolBlocchiMT(Indice3, Indice), InStrRev(ListacolBlocchiMT(Indice3, Indice), "=") + 1)
 
                 End If
 
@@ -626,7 +632,7 @@ errore:
                     End If
                 End If
                 If Tipoinserimento = 2 Then
-                    x = 430
+                    x = 430 + (450 * Val(COLx))
                     Inserimento_terminazione1()
 
                 End If
@@ -972,8 +978,8 @@ usc:
                 Apparecchio(ConteggioApparecchio).ValoreAttributo(Conteggio) = Mid(List1.Items.Item(Indice), InStr(List1.Items.Item(Indice), "|") + 1)
 
             End If
-            ' A '.END ECAB' item also contains '.ECAB', so the test above has already opened a
-            ' device and raised Montante before this line lowers it.
+            ' A '.END ECAB' item, which the test above does not match, lowers Montante and closes
+            ' the current level.
             If InStr(List1.Items.Item(Indice), ".END ECAB") Then
                 Montante = Montante - 1
             End If

@@ -37,8 +37,8 @@ Friend Class Frm_blocchi_BT
     Public Sub PRJD1(ByRef LineaInput As String)
 
         ' Keys are matched anywhere in the line and case-insensitively, and every test runs. So
-        ' one line can add several entries; for example "NOME_PROGETTO=x" also matches
-        ' "PROGETTO=". The value is everything after the first "=" and must not contain "|", which
+        ' one line can add several entries; for example "NOME_PROGETTO=x" adds two IMPIANTO
+        ' entries. The value is everything after the first "=" and must not contain "|", which
         ' later separates value from tag.
         If InStr(LineaInput, "NOME_PROGETTO=", CompareMethod.Text) <> 0 Then
             list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=", CompareMethod.Text) + 1) & "|" & "IMPIANTO")
@@ -133,7 +133,7 @@ Friend Class Frm_blocchi_BT
         If InStr(LineaInput, "IP=", CompareMethod.Text) <> 0 Then
             list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=", CompareMethod.Text) + 1) & "|" & "Q_IP")
         End If
-        If InStr(LineaInput, "PROGETTO=", CompareMethod.Text) <> 0 Then
+        If InStr(LineaInput, "PROGETTO=", CompareMethod.Text) <> 0 And InStr(LineaInput, "NOME_PROGETTO=", CompareMethod.Text) = 0 Then
             list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=", CompareMethod.Text) + 1) & "|" & "PROGETTO")
         End If
         If InStr(LineaInput, "ARCHIVIO=", CompareMethod.Text) <> 0 Then
@@ -259,6 +259,10 @@ Friend Class Frm_blocchi_BT
             List1.Items.Add(Trim(VarCavi) & "|" & "DESCRIZIONE6")
             N_CAV_F = ""
             S_CAV_F = ""
+            N_CAV_N = ""
+            S_CAV_N = ""
+            N_CAV_P = ""
+            S_CAV_P = ""
         End If
         ' ".PLNT" is not contained in ".END PLNT" because a space precedes the P, so each header
         ' line adds only one of these markers.
@@ -438,10 +442,10 @@ Friend Class Frm_blocchi_BT
         typeCode(2) = 66 ' DXF code for the ATTRIB following flag
         data(2) = 1
 
-        Dim groupCode As Object = Nothing
-        Dim dataValue As Object = Nothing
-        Array.Copy(typeCode, groupCode, 2)
-        Array.Copy(data, dataValue, 2)
+        Dim groupCode As Object = New Short(2) {}
+        Dim dataValue As Object = New Object(2) {}
+        Array.Copy(typeCode, groupCode, 3)
+        Array.Copy(data, dataValue, 3)
 
         selSet.Select(CType(0, SelectionSetType), Nothing, Nothing, groupCode, dataValue)
 
@@ -470,8 +474,8 @@ Friend Class Frm_blocchi_BT
     Public Sub Salvafile1()
 
 
-        ' Any save error, or an empty NomefileSALVA, lands in fine and marks CAD inactive;
-        ' Premoelabora reads that flag.
+        ' Any save error, or an empty NomefileSALVA, lands in fine, which logs it and marks CAD
+        ' inactive; Premoelabora reads that flag.
         On Error GoTo fine
         If NomefileSALVA <> "" Then
             ObjIntellicad.ActiveDocument.Regen()
@@ -481,7 +485,8 @@ Friend Class Frm_blocchi_BT
         End If
 fine:
         INTELLICAD_ATTIVO = False
-
+        erroririscontrati = 1
+        scrivologerrrorielab("Errore generico rielaborare file:" & nomef)
     End Sub
     Public Sub Inserisci_blocchi1()
         Nuovo_foglio = 0 : Progressivo2 = 0
@@ -497,10 +502,11 @@ fine:
         ProgressBar2.Visible = True
         Dim agg As Short
         ' With n rows agg is 625 / n rounded to Short; for example 7 rows give 89.3, then 89, and
-        ' a width of 623. With no rows 625 / 0 is infinity and the conversion throws.
-        agg = System.Math.Abs((625 / numerorigaBlocchiBT))
+        ' a width of 623. With no rows agg stays 0 and the loop below does nothing.
+        If numerorigaBlocchiBT > 0 Then agg = System.Math.Abs((625 / numerorigaBlocchiBT))
         ProgressBar2.Width = System.Math.Abs(numerorigaBlocchiBT * agg)
         ProgressBar2.Maximum = numerorigaBlocchiBT
+        ProgressBar2.Value = 0
         For Indice3 = 1 To numerorigaBlocchiBT
             MontanteR = 0
             x0 = 450 * Val(COLx)
@@ -697,9 +703,9 @@ fine:
         For Indice = 4 To Colonnelista1
             If ListacolBlocchiBT(Indice3, Indice) <> "" Then
                 If InStr(ListacolBlocchiBT(Indice3, Indice), "=", CompareMethod.Text) <> 0 Then
-                    ' Values must not contain "=", because the split is made at the first one.
-                    valore(Indice) = Mid(ListacolBlocchiBT(Indice3, Indice), 1, InStr(ListacolBlocchiBT(Indice3, Indice), "=", CompareMethod.Text) - 1)
-                    Etichetta(Indice) = Mid(ListacolBlocchiBT(Indice3, Indice), InStr(ListacolBlocchiBT(Indice3, Indice), "=", CompareMethod.Text) + 1)
+                    ' The split is made at the last "=", so a value may contain one.
+                    valore(Indice) = Mid(ListacolBlocchiBT(Indice3, Indice), 1, InStrRev(ListacolBlocchiBT(Indice3, Indice), "=", , CompareMethod.Text) - 1)
+                    Etichetta(Indice) = Mid(ListacolBlocchiBT(Indice3, Indice), InStrRev(ListacolBlocchiBT(Indice3, Indice), "=", , CompareMethod.Text) + 1)
                 End If
                 ImpostaAttributi1(valore, Etichetta, blockRefObj, Indice)
             Else
@@ -927,31 +933,32 @@ fine:
 
         End If
         xxfile = New StreamReader(nomef, System.Text.Encoding.UTF8)
+        Try
+            Do
+                LineaInput = xxfile.ReadLine()
+                If LineaInput Is Nothing Then
+                    Exit Do
+                End If
+                ' A line with "." and no "=" counts as a section header; for example ".PRJD" gives 1
+                ' and ".END PRJD" gives 2. Lines before the first header are ignored. The first
+                ' section goes to PRJD1 and every later one, header lines included, goes to PLNT1.
+                If InStr(LineaInput, ".", CompareMethod.Text) <> 0 And InStr(LineaInput, "=", CompareMethod.Text) = 0 Then
+                    Indice4 = Indice4 + 1
+                End If
+                If (Indice4 = 1) Then
 
+                    Call PRJD1(LineaInput)
 
-        Do
-            LineaInput = xxfile.ReadLine()
-            If LineaInput Is Nothing Then
-                Exit Do
-            End If
-            ' A line with "." and no "=" counts as a section header; for example ".PRJD" gives 1
-            ' and ".END PRJD" gives 2. Lines before the first header are ignored. The first
-            ' section goes to PRJD1 and every later one, header lines included, goes to PLNT1.
-            If InStr(LineaInput, ".", CompareMethod.Text) <> 0 And InStr(LineaInput, "=", CompareMethod.Text) = 0 Then
-                Indice4 = Indice4 + 1
-            End If
-            If (Indice4 = 1) Then
+                End If
+                If (Indice4 > 1) Then
 
-                Call PRJD1(LineaInput)
+                    Call PLNT1(LineaInput)
 
-            End If
-            If (Indice4 > 1) Then
-
-                Call PLNT1(LineaInput)
-
-            End If
-        Loop
-        xxfile.Close()
+                End If
+            Loop
+        Finally
+            xxfile.Close()
+        End Try
 
         Dim forFileExists As Boolean = My.Computer.FileSystem.FileExists(nomef)
         If forFileExists Then

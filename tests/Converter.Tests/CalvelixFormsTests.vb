@@ -102,12 +102,12 @@ Public Class CalvelixFormsTests
     Public Sub MtuBecomesAMediumVoltageSingleLineDiagram()
         Block("tipmt", "LINE 0 20 -290 0 400 -20 0")
         WriteExport("cells.mtu", ".PRJD", "NOME_PROGETTO=Demo", "TENSIONE=15", "SCHEMI_TIPICI=tipmt:A:1;", ".END PRJD",
-                    ".CELL 1", "MARCATURA=1", "EMF_CELLA=TRAFO_U.EMF", "LUN_CELLA=1", "SIGLATURA=Arrivo", "..END CELL")
+                    ".CELL 1", "MARCATURA=1", "EMF_CELLA=TRAFO_U.EMF", "LUN_CELLA=1", "SIGLATURA=Arrivo", "UNP_UTENZA=15000", "UNS_UTENZA=400", "..END CELL")
 
         Assert.Empty(Convert(StartWithPdfs()))
 
         Dim cells = Inserts("cells.DWG")
-        Assert.Contains("trafo_u 150 620 POT_TR= RAPP_TRASF_TR= ISOL_TR=", cells)
+        Assert.Contains("trafo_u 150 620 POT_TR= RAPP_TRASF_TR=15000/400 ISOL_TR=", cells)
         Assert.Contains(cells, Function(b) b.StartsWith("testi_attributi_mt 150 620 NUMERO=1 DESCRIZIONE1=Arrivo "))
         Assert.Contains(cells, Function(b) b.StartsWith("att_tav_mtdati 0 330 ") AndAlso b.Contains(" KV_IMP=15 ") AndAlso b.Contains(" Q_TENS=15 ") AndAlso b.EndsWith(" NUMFOG=2 NUMFOGSEG=3"))
         ' The typical scheme, drawn below and right of its insertion point, keeps its sheet: the cover, the circuit sheet and its own.

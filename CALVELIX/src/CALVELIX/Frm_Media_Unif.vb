@@ -237,9 +237,9 @@ Errore:
             list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=", CompareMethod.Text) + 1) & "|ARCO")
         End If
 
-        ' InStr matches anywhere in the line, so NOME_PROGETTO= and RIF_PROGETTO= lines also match
-        ' here and add another PROGETTO entry.
-        If InStr(LineaInput, "PROGETTO=", CompareMethod.Text) Then
+        ' This is matched at the line start, so NOME_PROGETTO= and RIF_PROGETTO= lines do not
+        ' match here.
+        If Mid(LineaInput, 1, 9) = "PROGETTO=" Then
             list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=", CompareMethod.Text) + 1) & "|PROGETTO")
         End If
 
@@ -375,12 +375,12 @@ Errore:
                 End If
             End If
             ListacolUNIMT(numerorigaUNIMT, 7) = Mid(LineaInput, InStr(LineaInput, "=", CompareMethod.Text) + 1) & "|TIPO_TR"
-            If InStr(LineaInput, "UNP_UTENZA=", CompareMethod.Text) Then
-                UNP_UTENZA = CDbl(Mid(LineaInput, (InStr(LineaInput, "=", CompareMethod.Text) + 1)))
-            End If
-            If InStr(LineaInput, "UNS_UTENZA=", CompareMethod.Text) Then
-                UNS_UTENZA = CDbl(Mid(LineaInput, (InStr(LineaInput, "=", CompareMethod.Text) + 1)))
-            End If
+        End If
+        If InStr(LineaInput, "UNP_UTENZA=", CompareMethod.Text) Then
+            UNP_UTENZA = CDbl(Mid(LineaInput, (InStr(LineaInput, "=", CompareMethod.Text) + 1)))
+        End If
+        If InStr(LineaInput, "UNS_UTENZA=", CompareMethod.Text) Then
+            UNS_UTENZA = CDbl(Mid(LineaInput, (InStr(LineaInput, "=", CompareMethod.Text) + 1)))
         End If
 
         If InStr(LineaInput, "POT_MON_UTENZA=", CompareMethod.Text) Then
@@ -958,8 +958,10 @@ Errore: 'CANCELLO LA RIGA
         GroupCodes(2) = 66
         dataValues(2) = 1
 
-        Array.Copy(GroupCodes, filtroCodici, 2)
-        Array.Copy(dataValues, filtroValori, 2)
+        filtroCodici = New Short(2) {}
+        filtroValori = New Object(2) {}
+        Array.Copy(GroupCodes, filtroCodici, 3)
+        Array.Copy(dataValues, filtroValori, 3)
 
         sSet1.Select(SeldeVia.SelectionSetType.vicSelectionSetAll, Nothing, Nothing, filtroCodici, filtroValori)
         ' Exactly one such block is expected. Finding none or several stops processing.
@@ -1015,8 +1017,9 @@ Errore: 'CANCELLO LA RIGA
 
         ' The bar width grows with the cell count. For example, 7 cells give step1 = 89 (625 / 7
         ' rounded to Short) and a width of 623.
-        step1 = Math.Abs(625 / numerorigaUNIMT)
+        step1 = Math.Abs(625 / Math.Max(numerorigaUNIMT, 1))
         ProgressBar1.Width = Math.Abs(numerorigaUNIMT * step1)
+        ProgressBar1.Value = 0
         ProgressBar1.Maximum = numerorigaUNIMT
 
 
@@ -1090,6 +1093,7 @@ Errore: 'CANCELLO LA RIGA
                         COLx = 0
                         x0 = 450 * Val(COLx)
                         y0 = 330 * Val(RIG)
+                        y = y0 + 290
 
                     End If
                     Colonna = 1
@@ -1312,31 +1316,33 @@ Errore: 'CANCELLO LA RIGA
         End If
 
         xxfile = New StreamReader(nomef, System.Text.Encoding.UTF8)
+        Try
+            Trafook = 0
+            TensTrasf = ""
+            TipoTrasf = ""
+            Do
+                LineaInput = xxfile.ReadLine
+                If LineaInput Is Nothing Then
+                    Exit Do
+                Else
 
-        Trafook = 0
-        TensTrasf = ""
-        TipoTrasf = ""
-        Do
-            LineaInput = xxfile.ReadLine
-            If LineaInput Is Nothing Then
-                Exit Do
-            Else
+                    ' Lines before the first ".CELL" are header lines for PRJD. From that line on,
+                    ' every line goes to ECOL, including the ".CELL" line itself.
+                    If InStr(LineaInput, ".CELL", CompareMethod.Text) Then
+                        Blocco = Blocco + 1
+                    End If
+                    If Blocco = 0 Then
+                        PRJD(LineaInput)
+                    End If
+                    If Blocco > 0 Then
+                        ECOL(LineaInput)
+                    End If
 
-                ' Lines before the first ".CELL" are header lines for PRJD. From that line on,
-                ' every line goes to ECOL, including the ".CELL" line itself.
-                If InStr(LineaInput, ".CELL", CompareMethod.Text) Then
-                    Blocco = Blocco + 1
                 End If
-                If Blocco = 0 Then
-                    PRJD(LineaInput)
-                End If
-                If Blocco > 0 Then
-                    ECOL(LineaInput)
-                End If
-
-            End If
-        Loop Until LineaInput Is Nothing
-        xxfile.Close()
+            Loop Until LineaInput Is Nothing
+        Finally
+            xxfile.Close()
+        End Try
 
 
         Dim fileExists As Boolean

@@ -137,7 +137,7 @@ Public Class CalvelixFormsTests
 
         Dim room = Inserts("room.DWG")
         Assert.Contains(room, Function(b) b.StartsWith("roombox 16 1360 TIPO=RB4 ") AndAlso b.Contains(" ZONAATIPO_USCITA1=Luce"))
-        Assert.Contains(room, Function(b) b.StartsWith("att_prog 0 1650 IMPIANTO=Demo IMPIANTO2= PROGETTO=Demo "))
+        Assert.Contains(room, Function(b) b.StartsWith("att_prog 0 1650 IMPIANTO=Demo IMPIANTO2= PROGETTO= "))
         Assert.Contains(room, Function(b) b.StartsWith("att_tav 0 1311.45 IMPIANTO=Demo ") AndAlso b.Contains(" RIF_QUADRO=R1 ") AndAlso b.Contains(" FILE=room.DWG "))
     End Sub
 

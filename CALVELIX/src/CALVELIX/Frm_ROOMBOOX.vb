@@ -42,7 +42,7 @@ On Error GoTo erroreelenco
         If InStr(LineaInput, "INTESTAZIONE4=") <> 0 Then Me.list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|" & "INTESTAZIONE4")
         If InStr(LineaInput, "REVISIONE=") <> 0 Then Me.list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|" & "REV")
         '****************************************************************
-        If InStr(LineaInput, "PROGETTO=") <> 0 Then Me.List1.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|" & "PROGETTO")
+        If InStr(LineaInput, "PROGETTO=") <> 0 And InStr(LineaInput, "NOME_PROGETTO=") = 0 Then Me.List1.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|" & "PROGETTO")
         If InStr(LineaInput, "COMMITTENTE=") <> 0 Then Me.List1.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|" & "COMMITTENTE1")
         If InStr(LineaInput, "COMMITTENTE2=") <> 0 Then Me.List1.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|" & "COMMITTENTE2")
         If InStr(LineaInput, "COMMITTENTE3=") <> 0 Then Me.List1.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|" & "COMMITTENTE3")
@@ -251,6 +251,7 @@ errPLNT1:
         ProgressBar2.Width = Math.Abs(contaprogressbar1 * ProgressbarStep)
 
         ProgressBar2.Maximum = contaprogressbar1
+        ProgressBar2.Value = 0
         Documento = ObjIntellicad.ActiveDocument
         ' BlkName and insPt still hold the values set by ELABORA_Dati_Roombox (Schema_ORB.dwg at
         ' 0,0). Attribute entries that come before the first BLOCCO entry are written to this
@@ -423,14 +424,16 @@ Err:
     End Sub
     Public Sub Salvafile1()
         On Error GoTo ERR_NOMEFILE
-        ' An empty file name, or any error from PurgeAll or SaveAs, ends here and marks the CAD
-        ' session as inactive.
+        ' An empty file name, or any error from PurgeAll or SaveAs, ends here, is logged and marks
+        ' the CAD session as inactive.
         If NomefileSALVA <> "" Then
             ObjIntellicad.ActiveDocument.PurgeAll()
             ObjIntellicad.ActiveDocument.SaveAs(NomefileSALVA, VERSIONE)
         Else
 ERR_NOMEFILE:
             INTELLICAD_ATTIVO = False
+            erroririscontrati = 1
+            scrivologerrrorielab("Errore generico rielaborare file:" & nomef)
         End If
     End Sub
     Public Sub INSERISCI_BLOCCOtav_roombox()
@@ -485,7 +488,10 @@ On Error GoTo errINSERISCI_BLOCCOprog
         Exit Sub
 
 errINSERISCI_BLOCCOprog:
+        MsgBox(objUtil.GetResourceString("ErrorRB"))
         Interrompi = 1
+        erroririscontrati = 1
+        scrivologerrrorielab("Errore generico rielaborare file:" & nomef)
         Exit Sub
 
     End Sub

@@ -136,8 +136,8 @@ Public Class Frm_ups
         If InStr(LineaInput, ".END ECOM", vbTextCompare) <> 0 Then
             List1.Items.Add(".END ECOM")
         End If
-        ' A ".END ECOM" line also contains ".ECOM", so it adds both items and increments
-        ' New_blocco.
+        ' A ".END ECOM" line does not contain ".ECOM", because a space precedes the E, so only the
+        ' opening line adds an item and increments New_blocco.
         If InStr(LineaInput, ".ECOM", vbTextCompare) <> 0 Then
             List1.Items.Add(".ECOM")
             New_blocco = New_blocco + 1
@@ -332,8 +332,7 @@ SaltaFile2:
         Dim a As Integer
         Dim Verifica As Integer
 
-        ' Every item containing .ECOM starts a new device record, and a .END ECOM item contains
-        ' that text as well.
+        ' Every item containing .ECOM starts a new device record; .END ECOM lines add no item.
         For Indice = 0 To List1.Items.Count - 1
             If InStr(List1.Items(Indice), ".ECOM", vbTextCompare) <> 0 Then
                 Progressivo = Progressivo + 1
@@ -369,7 +368,7 @@ SaltaFile2:
 
             Blocco = ""
 
-            If Apparec(i).ValoreAttributo(1) = "TIPO" Then
+            If Apparec(i).ValoreAttributo IsNot Nothing AndAlso Apparec(i).ValoreAttributo(1) = "TIPO" Then
                 Blocco = Apparec(i).NomeAttributo(1)
             End If
 
@@ -425,6 +424,8 @@ L0:
 L0:
             ' Tells Premoelabora the save failed so it skips the closing steps.
             INTELLICAD_ATTIVO = False
+            erroririscontrati = 1
+            scrivologerrrorielab("Errore generico rielaborare file:" + nomef)
 
             Exit Sub
 SaltaT:
@@ -441,11 +442,12 @@ SaltaT:
 
         ProgressBar2.Visible = True
         Dim valore_ras As Short
-        ' numeroriga must be at least 1 here. The quotient is rounded to a Short: with 2 rows,
+        ' With no rows the bar width is 0. The quotient is rounded to a Short: with 2 rows,
         ' 312.5 becomes 312, giving a bar width of 624.
-        valore_ras = Math.Abs(625 / numeroriga)
+        If numeroriga > 0 Then valore_ras = Math.Abs(625 / numeroriga)
         ProgressBar2.Width = Math.Abs(numeroriga * valore_ras)
         ProgressBar2.Maximum = numeroriga
+        ProgressBar2.Value = 0
         For Indice3 = 1 To numeroriga
             x0 = 0
             x = 0

@@ -440,15 +440,15 @@ Partial Friend Class frm_unifilare_bt
         End If
         If InStr(LineaInput, "SEZ_DIST=", CompareMethod.Text) <> 0 Then
             If InStr(LineaInput, "=FN", CompareMethod.Text) <> 0 Then lIST2.Items.Add("2P|A_POLI")
-            If InStr(LineaInput, "=FF", CompareMethod.Text) <> 0 Then lIST2.Items.Add("2P|A_POLI")
-            If InStr(LineaInput, "=FFF", CompareMethod.Text) <> 0 Then lIST2.Items.Add("3P|A_POLI")
+            If InStr(LineaInput, "=FF", CompareMethod.Text) <> 0 And InStr(LineaInput, "=FFF", CompareMethod.Text) = 0 Then lIST2.Items.Add("2P|A_POLI")
+            If InStr(LineaInput, "=FFF", CompareMethod.Text) <> 0 And InStr(LineaInput, "=FFFN", CompareMethod.Text) = 0 Then lIST2.Items.Add("3P|A_POLI")
             If InStr(LineaInput, "=FFFN", CompareMethod.Text) <> 0 Then lIST2.Items.Add("4P|A_POLI")
 
         End If
         If InStr(LineaInput, "SEZ_DISTR=", CompareMethod.Text) <> 0 Then
             If InStr(LineaInput, "=FN", CompareMethod.Text) <> 0 Then lIST2.Items.Add("2P|A_POLI")
-            If InStr(LineaInput, "=FF", CompareMethod.Text) <> 0 Then lIST2.Items.Add("2P|A_POLI")
-            If InStr(LineaInput, "=FFF", CompareMethod.Text) <> 0 Then lIST2.Items.Add("3P|A_POLI")
+            If InStr(LineaInput, "=FF", CompareMethod.Text) <> 0 And InStr(LineaInput, "=FFF", CompareMethod.Text) = 0 Then lIST2.Items.Add("2P|A_POLI")
+            If InStr(LineaInput, "=FFF", CompareMethod.Text) <> 0 And InStr(LineaInput, "=FFFN", CompareMethod.Text) = 0 Then lIST2.Items.Add("3P|A_POLI")
             If InStr(LineaInput, "=FFFN", CompareMethod.Text) <> 0 Then lIST2.Items.Add("4P|A_POLI")
         End If
 
@@ -466,15 +466,6 @@ Partial Friend Class frm_unifilare_bt
         End If
         If InStr(LineaInput, "CNT_POLI=", CompareMethod.Text) <> 0 Then
             lIST2.Items.Add(Mid(LineaInput, InStr(LineaInput, "=", CompareMethod.Text) + 1) & "|K_POLI")
-        End If
-
-
-        If InStr(LineaInput, "CTN_SIGLA=", CompareMethod.Text) <> 0 Then
-            lIST2.Items.Add(Mid(LineaInput, InStr(LineaInput, "=", CompareMethod.Text) + 1) & "|APP_N")
-        End If
-
-        If InStr(LineaInput, "SEZ_SIGLA=", CompareMethod.Text) <> 0 Then
-            lIST2.Items.Add(Mid(LineaInput, InStr(LineaInput, "=", CompareMethod.Text) + 1) & "|APP_N")
         End If
 
         If InStr(LineaInput, "CNT_TAGLIA=", CompareMethod.Text) <> 0 Then

@@ -421,10 +421,10 @@ Partial Class frm_unifilare_bt
 
 ' Sets the same flags as the level-4 stop, so callers see both cases as an interrupted run.
 ErrHand:
-        utility.GetResourceString("ErrorBTIn", vbCrLf & Err.Description & vbCrLf & Err.Source)
+        Dim messaggioErrore As String = utility.GetResourceString("ErrorBTIn", vbCrLf & Err.Description & vbCrLf & Err.Source)
         Interrompi = 1
         erroririscontrati = 1
-        scrivologerrrorielab("Errore generico rielaborare file:" & nomef)
+        scrivologerrrorielab("Errore generico rielaborare file:" & nomef & " " & messaggioErrore)
     End Sub
 End Class
 End Namespace

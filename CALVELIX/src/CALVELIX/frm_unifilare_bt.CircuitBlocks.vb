@@ -65,9 +65,9 @@ Partial Friend Class frm_unifilare_bt
             ' suffixed name.
             If (InStr(ListacolUNIBT(numerorigaUNIBTCorrente, 1), "CTAC3", vbTextCompare) <> 0 Or Mid(ListacolUNIBT(Indice3, 1), 1, 2) = "TL") Then
                 If numerorigaUNIBTCorrente <> RighelistaTotali Then numerorigaUNIBTCorrente = numerorigaUNIBTCorrente + 1
-                If Not (InStr(ListacolUNIBT(numerorigaUNIBTCorrente, 1), "AV_", vbTextCompare) <> 0 Or InStr(ListacolUNIBT(numerorigaUNIBTCorrente, 1), "TES", vbTextCompare) <> 0) Then
+                If numerorigaUNIBTCorrente = Indice3 Or Not (InStr(ListacolUNIBT(numerorigaUNIBTCorrente, 1), "AV_", vbTextCompare) <> 0 Or InStr(ListacolUNIBT(numerorigaUNIBTCorrente, 1), "TES", vbTextCompare) <> 0) Then
 
-                    numerorigaUNIBTCorrente = numerorigaUNIBTCorrente - 1
+                    numerorigaUNIBTCorrente = Indice3
                     numerocolonnaUNIBTlist01 = 1
                 Else
                     numerorigaUNIBTCorrente = numerorigaUNIBTCorrente - 1

@@ -326,6 +326,7 @@ Partial Class frm_unifilare_bt
             x0 = 450 * (Val(COLx) - 1)
             y0 = 330 * Val(RIG)
             x = x0 + X1
+            y = y0 + Y1
         End If
         ' Montante2 is used once and then cleared, so later dots fall back to Montante1.
         If Montante2 < Montante And Montante2 <> 0 Then

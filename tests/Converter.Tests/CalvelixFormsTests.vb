@@ -41,7 +41,7 @@ Public Class CalvelixFormsTests
         Assert.Contains("imt 192 1600 CIRC_NUM=1 DESCRIZIONE1=Luci APP_TIPO=iC60N", board)
         Assert.Contains("cliv2 192 1560", board)
         Assert.Contains("sb_i-dsem 192 1600", board)
-        Assert.Contains(board, Function(b) b.StartsWith("att_prog 0 1650 IMPIANTO=Demo IMPIANTO2= PROGETTO=Demo ") AndAlso b.Contains(" QUADRO1=QG "))
+        Assert.Contains(board, Function(b) b.StartsWith("att_prog 0 1650 IMPIANTO=Demo IMPIANTO2= PROGETTO= ") AndAlso b.Contains(" QUADRO1=QG "))
         Assert.Contains("imt 192 1600 CIRC_NUM=1 DESCRIZIONE1=Prese APP_TIPO=iC60N", Inserts("plant.DWG"))
         ' The sheet type kept in the drawing: Elu, Soc.
         Assert.Contains("VAR USERI5 2", File.ReadAllLines(Path.Combine(Destination, "board.DWG")))

@@ -40,10 +40,6 @@ Partial Class frm_unifilare_bt
             list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=", CompareMethod.Text) + 1) & "|" & "CLIENTE2")
         End If
 
-        If InStr(LineaInput, "NOME_PROGETTO=", CompareMethod.Text) Then
-            list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=", CompareMethod.Text) + 1) & "|" & "IMPIANTO")
-        End If
-
         If InStr(LineaInput, "NOME_PROGETTO2=", CompareMethod.Text) Then
             list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=", CompareMethod.Text) + 1) & "|" & "IMPIANTO2")
         End If
@@ -87,9 +83,9 @@ Partial Class frm_unifilare_bt
             list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=", CompareMethod.Text) + 1) & "|" & "REV")
         End If
 
-        ' Keys match as substrings, so this also fires on NOME_PROGETTO=, RIF_PROGETTO= and
-        ' TIPO_PROGETTO= lines. One input line can add several entries.
-        If InStr(LineaInput, "PROGETTO=", CompareMethod.Text) Then
+        ' Keys match as substrings, so this also fires on RIF_PROGETTO= lines; NOME_PROGETTO= and
+        ' TIPO_PROGETTO= lines are left out. One input line can add several entries.
+        If InStr(LineaInput, "PROGETTO=", CompareMethod.Text) <> 0 And InStr(LineaInput, "NOME_PROGETTO=", CompareMethod.Text) = 0 And InStr(LineaInput, "TIPO_PROGETTO=", CompareMethod.Text) = 0 Then
             List1.Items.Add(Mid(LineaInput, InStr(LineaInput, "=", CompareMethod.Text) + 1) & "|" & "PROGETTO")
         End If
 

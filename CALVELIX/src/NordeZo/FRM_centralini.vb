@@ -301,6 +301,7 @@ Friend Class FRM_centralini
                     Call Ripulisci_matrice()
                     Call Aggiungi_bloccocentr()
                     CARPENTERIA = Carp
+                    BLOCCOMOD = 0
                     INSERIMENTO_MODULARE = 0
                 End If
                 'solo se nuovo blocco con stessa carpenteria
@@ -312,7 +313,7 @@ Friend Class FRM_centralini
                         Exit Sub
                     End If
                     Call Aggiungi_bloccoGEN_CENTR()
-                    NumBlocco = BLOCCOMOD
+                    BLOCCOMOD = NumBlocco
                 End If
             ElseIf (InStr(List1.Items(x1), "l=")) <> 0 And INSERIMENTO_MODULARE = 0 Then
                 ' Example: "l=360" gives 0.36.
@@ -787,7 +788,7 @@ L0:
         Else
             If Atributoblocco <> "" Then
                 Config_centr(XINDEX, 0) = Config_centr(XINDEX, 0) + Atributoblocco
-                If IncrementaY = 0 Then
+                If IncrementaY = 0 Or XINDEX = 1 Then
 
                     X1bt = X0bt + Mid(Atributoblocco, 1, InStr(Atributoblocco, ":") - 1)
                     Y1bt = Y0bt + Mid(Atributoblocco, InStr(Atributoblocco, ":") + 1)

@@ -365,9 +365,9 @@ Friend Class FRM_mt
         If NomefileSALVA <> "" Then
             ObjIntellicad.ActiveDocument.Regen()
             ObjIntellicad.ActiveDocument.SaveAs(NomefileSALVA, VERSIONE)
-            ' After saving, the input file is deleted; a failed delete is ignored.
+            ' After saving a completed run, the input file is deleted; a failed delete is ignored.
             File_Ins = My.Computer.FileSystem.FileExists(nomef)
-            If File_Ins Then
+            If File_Ins And Interrompi = 0 Then
                 On Error Resume Next
                 Kill(nomef)
             End If
@@ -496,6 +496,7 @@ L0:
             Salvafile_mt()
             Interrompi = 0
             If INTELLICAD_ATTIVO = False Then
+                Disabilita_IntelliCAD1_mt()
                 PremoAnnulla()
                 Me.Hide()
                 Exit Sub

@@ -335,6 +335,7 @@ Partial Class FrmInizio
         Me.RadioPdf2.Size = New System.Drawing.Size(176, 17)
         Me.RadioPdf2.TabIndex = 34
         Me.RadioPdf2.Text = "One File per DWG - Black&White"
+        Me.RadioPdf2.UseMnemonic = False
         Me.RadioPdf2.UseVisualStyleBackColor = True
         '
         'RadioPdf3
@@ -346,6 +347,7 @@ Partial Class FrmInizio
         Me.RadioPdf3.Size = New System.Drawing.Size(128, 17)
         Me.RadioPdf3.TabIndex = 33
         Me.RadioPdf3.Text = "One File - Black&White"
+        Me.RadioPdf3.UseMnemonic = False
         Me.RadioPdf3.UseVisualStyleBackColor = True
         '
         'RadioPdf

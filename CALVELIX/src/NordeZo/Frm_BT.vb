@@ -110,10 +110,10 @@ Partial Friend Class Frm_BT
 
         ' Only lines that begin with x= or y= set the offsets used by newExport. The InStr tests
         ' elsewhere match a key anywhere in the line.
-        If LineaInput.Substring(0, 2) = "x=" <> 0 Then
+        If LineaInput.StartsWith("x=", StringComparison.Ordinal) Then
             ValoreX = CDbl(Mid(LineaInput, (InStr(LineaInput, "=")) + 1))
         End If
-        If LineaInput.Substring(0, 2) = "y=" <> 0 Then
+        If LineaInput.StartsWith("y=", StringComparison.Ordinal) Then
             ValoreY1 = CDbl(Mid(LineaInput, (InStr(LineaInput, "=")) + 1))
         End If
 
@@ -331,7 +331,7 @@ Partial Friend Class Frm_BT
                 clUtility.AddLogLine("ImpostaAttributi1 - hasAtt...", False)
                 If Blocco.GetAttributes.Count > 0 Then
                     clUtility.AddLogLine("ImpostaAttributi1 - getatt...", False)
-                    For Indice1 As Short = 1 To Blocco.GetAttributes.Count - 1
+                    For Indice1 As Short = 1 To Blocco.GetAttributes.Count
 
                         clUtility.AddLogLine("ImpostaAttributi1 - for...", False)
 
@@ -505,6 +505,7 @@ Partial Friend Class Frm_BT
                     ' CARPENTERIA is updated only after the insert, so later entries of the same
                     ' enclosure no longer take this branch.
                     CARPENTERIA = CarpCorr
+                    BLOCCOMOD = 0
                     INSERIMENTO_MODULARE = 0
                 End If
 
@@ -514,7 +515,7 @@ Partial Friend Class Frm_BT
                     Bloccoesistente(Blocco)
                     If Interrompi = 1 Then Exit Sub
                     Aggiungi_bloccoGEN(I)
-                    BloccoModCorr = BLOCCOMOD
+                    BLOCCOMOD = BloccoModCorr
                 End If
 
             ElseIf InStr(List1.Items(I), "l=") <> 0 And (INSERIMENTO_MODULARE = 0) Then 'Calcola le Y0bt per i moduali modulari 30-11-2011
@@ -1311,18 +1312,21 @@ L0:     MsgBox(objUtil.GetResourceString("ErrorInsertIn", BlkName))
         LastValidDwgX = New List(Of Integer)
         clUtility.AddLogLine("elabora - 1...", False)
         xxfile = New System.IO.StreamReader(nomef, System.Text.Encoding.UTF8)
-        Do While True
-            LINEA = xxfile.ReadLine()
-            If LINEA Is Nothing Then Exit Do
-            If LINEA = "..endpln" Then
-                Gestione = Gestione + 1
-            End If
-            ' The "..endpln" line itself already goes to PLNT1, because Gestione is raised before
-            ' the calls. Lines after a second "..endpln" reach neither parser.
-            If Gestione = 0 Then PRJD1(LINEA)
-            If Gestione = 1 Then PLNT1(LINEA)
-        Loop
-        xxfile.Close()
+        Try
+            Do While True
+                LINEA = xxfile.ReadLine()
+                If LINEA Is Nothing Then Exit Do
+                If LINEA = "..endpln" Then
+                    Gestione = Gestione + 1
+                End If
+                ' The "..endpln" line itself already goes to PLNT1, because Gestione is raised before
+                ' the calls. Lines after a second "..endpln" reach neither parser.
+                If Gestione = 0 Then PRJD1(LINEA)
+                If Gestione = 1 Then PLNT1(LINEA)
+            Loop
+        Finally
+            xxfile.Close()
+        End Try
 
         X0bt = 105
         Y0bt = 270

@@ -169,10 +169,18 @@ Friend Class Frm_mod
 				If InStr(EMFA, ".") <> 0 Then
 					EMFA = Mid(EMFA, 1, InStr(EMFA, ".") - 1)
 				End If
+				Nomeblocco = 0
 				For Indice = 1 To Righe_file
 					If UCase(FILE_emf_dwg(Indice, 0)) = EMFA Then
 						If Nomeblocco = 0 Then
 							Stringa_completa = "dwX=" & FILE_emf_dwg(Indice, 1)
+							If InStr(Trim(FILE_emf_dwg(Indice, 1)), "$") <> 0 Then
+								List1.Items.Add(CARPENTERIA & "%" & BLOCCOMOD & "$" & "dwX=" & Mid(Trim(FILE_emf_dwg(Indice, 1)), 1, InStr(Trim(FILE_emf_dwg(Indice, 1)), "$") - 1))
+								List1.Items.Add(CARPENTERIA & "%" & BLOCCOMOD & "$passi=" & Mid(Trim(FILE_emf_dwg(Indice, 1)), InStr(Trim(FILE_emf_dwg(Indice, 1)), "$") + 1))
+							Else
+								List1.Items.Add(CARPENTERIA & "%" & BLOCCOMOD & "$" & "dwX=" & Trim(FILE_emf_dwg(Indice, 1)))
+							End If
+							Progressione_barra = Progressione_barra + 1
 							Nomeblocco = 1
 							Exit For
 						End If
@@ -251,7 +259,7 @@ Friend Class Frm_mod
 
 		If Blocco.HasAttributes Then
 			If Blocco.GetAttributes.Count > 0 Then
-				For Indice1 = 1 To (Blocco.GetAttributes.Count - 1)
+				For Indice1 = 1 To Blocco.GetAttributes.Count
 					If (Blocco.GetAttributes(Indice1).TagString = Etichetta) And Etichetta <> "" Then
 						Blocco.GetAttributes(Indice1).TextString = valore
 						Blocco.GetAttributes(Indice1).Update()
@@ -341,6 +349,9 @@ Friend Class Frm_mod
 			If InStr(List1.Items(IND_BL), "CARP_N=") <> 0 Then
 				IndiceCarpenteria = Mid(List1.Items(IND_BL), InStr(List1.Items(IND_BL), "=") + 1)
 				Aggiungi_bloccocarp()
+				If Interrompi = 1 Then
+					Exit Sub
+				End If
 			End If
 
 			If InStr(List1.Items(IND_BL), "dwg=") <> 0 Then	'CARICO IL NOME DEL BLOCCO
@@ -601,8 +612,8 @@ Friend Class Frm_mod
 
 
 	''' <summary>
-	''' After a named save the input file nomef is deleted. Execution reaches ErrorConv both after
-	''' an error and after a named save, so INTELLICAD_ATTIVO ends False either way. Premoelabora
+	''' After a named save the input file nomef is deleted. Execution reaches ErrorConv only after
+	''' an error, and INTELLICAD_ATTIVO then ends False. Premoelabora
 	''' reads that flag after an interrupted run.
 	''' </summary>
 	Public Sub Salvafile1()
@@ -620,8 +631,8 @@ Friend Class Frm_mod
 		On Error GoTo ErrorConv
 		If NomefileSALVA = "" Then
 			ObjIntellicad.ActiveDocument.SaveAs(NomefileSALVA, VERSIONE)
-			Exit Sub
 		End If
+		Exit Sub
 ErrorConv:
 		INTELLICAD_ATTIVO = False
 	End Sub
@@ -634,7 +645,7 @@ ErrorConv:
 		On Error GoTo malfunzionamento1
 		Dim XX1 As Double
 		Dim YY1 As Double
-		XX1 = X0bt - CarpX(IndiceCarpenteria) + GenericoX(IndiceBloccogenerico)
+		XX1 = X0bt1 + GenericoX(IndiceBloccogenerico)
 		YY1 = Y0bt - GenericoY(IndiceBloccogenerico)
 
 		myStartPt = ObjIntellicad.Library.CreatePoint(XX1, YY1)
@@ -658,6 +669,8 @@ ErrorConv:
 malfunzionamento1:
 	End Sub
 	Public Sub Aggiungi_bloccocarp()
+		Dim c As clUtility
+		c = New clUtility
 		On Error GoTo malfunzionamento1
 		Dim mezzovuoto As Double
 		Dim mezzovuotoY As Double
@@ -670,10 +683,10 @@ malfunzionamento1:
 		'		Dimensione X della piastra di contenimento....
 		Dim Larghezza_piastra_CarpX As Double
 		Larghezza_piastra_CarpX = CarpX(IndiceCarpenteria) + mezzovuoto
-		' Frames flow left to right. When the plate would pass 420 units per page, the layout
+		' Frames flow left to right. When the plate would pass 420 units into its column, the layout
 		' moves to the next 450-unit column, 90 units in. Example: on page 1 with X0bt 400 and
 		' width 30, 430 > 420, so page 2 starts at X 540.
-		If X0bt + Larghezza_piastra_CarpX > (420 * Pag_corrente) Then
+		If X0bt + Larghezza_piastra_CarpX > (450 * (Pag_corrente - 1) + 420) Then
 			Pag_corrente = Pag_corrente + 1
 			'***************************************************************************		
 			ColX = Pag_corrente - 1
@@ -722,7 +735,10 @@ malfunzionamento1:
 		Y0bt = Y0bt
 		Exit Sub
 malfunzionamento1:
-
+		MsgBox(c.GetResourceString("ErrorInsertIn", NOMEBLOC) & vbCrLf & Err.Description)
+		Interrompi = 1
+		erroririscontrati = 1
+		scrivologerrrorielab("Errore generico rielaborare file:" & nomef)
 	End Sub
 
 	Public Sub CercaAttributi(ByRef Blocco As Object)
@@ -917,20 +933,23 @@ malfunzionamento1:
 		Noh = 0
 		versione_ufu = 0
 		xxfile = New System.IO.StreamReader(nomef, System.Text.Encoding.UTF8)
+		Try
 lblLeggiRiga:
-		sa = xxfile.ReadLine
-		If sa Is Nothing Then GoTo Ufo_fine
-		If sa = "..endpln" Then
-			Indice_pln = Indice_pln + 1
-		End If
-		If Indice_pln = 0 Then
-			PRJD1(sa)
-		Else
-			PLNT2(sa)
-		End If
-		GoTo lblLeggiRiga
+			sa = xxfile.ReadLine
+			If sa Is Nothing Then GoTo Ufo_fine
+			If sa = "..endpln" Then
+				Indice_pln = Indice_pln + 1
+			End If
+			If Indice_pln = 0 Then
+				PRJD1(sa)
+			Else
+				PLNT2(sa)
+			End If
+			GoTo lblLeggiRiga
 Ufo_fine:
-		xxfile.Close()
+		Finally
+			xxfile.Close()
+		End Try
 		' Top-left corner of the first plate on page 1.
 		X0bt = 90
 		Y0bt = 280

@@ -200,7 +200,7 @@ Module Module1
     Function LeggiChiaveStringa(ByVal sChiave As String, ByVal sNome As String, ByRef sValore As String, Optional ByVal sDefault As String = "") As Boolean
         Dim bRet As Boolean = False
         Try
-            If My.Computer.Registry.CurrentUser.OpenSubKey(sChiave) IsNot Nothing Then
+            If My.Computer.Registry.LocalMachine.OpenSubKey(sChiave) IsNot Nothing Then
                 Dim tmpValore As String = CType(My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\" & sChiave, sNome, sDefault), String)
                 Percorsolibrerie = tmpValore
                 bRet = True
@@ -263,7 +263,7 @@ Module Module1
         System.Threading.Thread.Sleep(1000)
         Exit Sub
 L3:
-        libro1.GetResourceString("MissingLibraries")
+        MsgBox(libro1.GetResourceString("MissingLibraries"))
         End
     End Sub
     Public lstAttributes As New List(Of clAttribute)
@@ -381,6 +381,7 @@ L0:
 
         If p.Length > 0 Then
             p(0).Kill()
+            KillApp = True
         End If
 
     End Function
@@ -504,100 +505,69 @@ L0:
         FileCopy(FileExei & ".DWG", FileExei & "-ElettraCAD.DWG")
         '//////// apro file rinominato /////////////////////////////////////////////////
         Dim ObjInt As SeldeVia.Document = ObjIntellicad.Documents.Open(FileExei & "-ElettraCAD.DWG")
-        Dim ssetObjx As SeldeVia.SelectionSet
-        ssetObjx = ObjInt.SelectionSets.Add("selection")
+        Try
+            Dim ssetObjx As SeldeVia.SelectionSet
+            ssetObjx = ObjInt.SelectionSets.Add("selection")
 
-        Dim pe1 As Point
-        Dim pe2 As Point
-        Dim p1 As Point
-        Dim p2 As Point
-        Dim p3 As Point
-        pe1 = ObjIntellicad.Library.CreatePoint
-        pe2 = ObjIntellicad.Library.CreatePoint
-        p1 = ObjIntellicad.Library.CreatePoint
-        p2 = ObjIntellicad.Library.CreatePoint
-        p3 = ObjIntellicad.Library.CreatePoint
+            Dim pe1 As Point
+            Dim pe2 As Point
+            Dim p1 As Point
+            Dim p2 As Point
+            Dim p3 As Point
+            pe1 = ObjIntellicad.Library.CreatePoint
+            pe2 = ObjIntellicad.Library.CreatePoint
+            p1 = ObjIntellicad.Library.CreatePoint
+            p2 = ObjIntellicad.Library.CreatePoint
+            p3 = ObjIntellicad.Library.CreatePoint
 
-        p1.x = 0
-        p1.y = 0
-        p1.z = 0
-        p2.z = 0
-        p3.z = 0
+            p1.x = 0
+            p1.y = 0
+            p1.z = 0
+            p2.z = 0
+            p3.z = 0
 
 
-        Dim InsertXDr As BlockInsert
+            Dim InsertXDr As BlockInsert
 
-        ' Inserted through ActiveDocument, so this relies on the drawing just opened being active.
-        ' The block is moved so its lower-left bounding corner sits at the origin, then exploded
-        ' into separate entities.
-        InsertXDr = ObjIntellicad.ActiveDocument.ModelSpace.InsertBlock(p1, soltaRa.clUtility.Conver_BlocchiToCAD(path & "\Blocchi\" & "SchBetaCAD.DWG"), 1, 1, 1, 0)
-        InsertXDr.GetBoundingBox(pe1, pe2)
-        InsertXDr.Move(pe1, p1)
-        InsertXDr.GetBoundingBox(pe1, pe2)
-        InsertXDr.Explode()
-        ObjIntellicad.ActiveDocument.ActiveViewport.ZoomExtents()
+            ' Inserted through ActiveDocument, so this relies on the drawing just opened being active.
+            ' The block is moved so its lower-left bounding corner sits at the origin, then exploded
+            ' into separate entities.
+            InsertXDr = ObjIntellicad.ActiveDocument.ModelSpace.InsertBlock(p1, soltaRa.clUtility.Conver_BlocchiToCAD(path & "\Blocchi\" & "SchBetaCAD.DWG"), 1, 1, 1, 0)
+            InsertXDr.GetBoundingBox(pe1, pe2)
+            InsertXDr.Move(pe1, p1)
+            InsertXDr.GetBoundingBox(pe1, pe2)
+            InsertXDr.Explode()
+            ObjIntellicad.ActiveDocument.ActiveViewport.ZoomExtents()
 
-        '*******ASSEGNO NUMERO AL CARTOUCH
-        Dim ix As Integer
+            '*******ASSEGNO NUMERO AL CARTOUCH
+            Dim ix As Integer
 
-        p2.y = CartYStart
-        Dim gt As Integer
-        Dim conta As Integer
-        Dim add_entobj As Entity
-        Dim contobjcolum As Integer
+            p2.y = CartYStart
+            Dim gt As Integer
+            Dim conta As Integer
+            Dim add_entobj As Entity
+            Dim contobjcolum As Integer
 
-        ' Title blocks are found by sliding a CartXStep by CartYStep window rightward until a cell
-        ' is empty, then dropping one row; an empty row ends the scan. With the defaults the first
-        ' cell spans (-5,1645)-(445,1975), the next (445,1645)-(895,1975), and the second row
-        ' starts at y 1315.
-        conta = 1
-        gt = -1
-        Do
-            gt = gt + 1
-            contobjcolum = 0
-            p2.x = CartXStart
-            p3.y = p2.y + CartYStep
-            Do
-                p3.x = p2.x + CartXStep
-                ' Clearing first keeps hits from piling up across cells; the loop condition reads
-                ' only the last window's count.
-                ssetObjx.Clear()
-                ssetObjx.Select(SeldeVia.SelectionSetType.vicSelectionSetInsideWindow, p2, p3)
-                If ssetObjx.Count > 0 Then
-                    ' Every entity in one cell gets the same number, counted from 1 in scan order,
-                    ' plus the cell's lower-left corner.
-                    xCartDataVals(1) = conta
-                    xCartDataVals(2) = p2
-
-                    For ix = 1 To ssetObjx.Count
-                        add_entobj = ssetObjx.Item(ix)
-                        add_entobj.SetXData(xCartXDataVals, xCartDataVals, "EleCAE_ZALLANEX")
-                    Next
-                    conta = conta + 1
-                    contobjcolum = contobjcolum + 1
-                End If
-
-                p2.x = p2.x + CartXStep
-
-            Loop Until ssetObjx.Count = 0
-            p2.y = p2.y - CartYStep
-        Loop Until contobjcolum = 0
-
-        '*******ASSEGNO NUMERO AL QUAD FRONTL
-        If gt = 0 Then
-            p2.y = QFrontYStart
+            ' Title blocks are found by sliding a CartXStep by CartYStep window rightward until a cell
+            ' is empty, then dropping one row; an empty row ends the scan. With the defaults the first
+            ' cell spans (-5,1645)-(445,1975), the next (445,1645)-(895,1975), and the second row
+            ' starts at y 1315.
             conta = 1
             gt = -1
             Do
                 gt = gt + 1
                 contobjcolum = 0
-                p2.x = QFrontXStart
-                p3.y = p2.y + QFrontYStep
+                p2.x = CartXStart
+                p3.y = p2.y + CartYStep
                 Do
-                    p3.x = p2.x + QFrontXStep
+                    p3.x = p2.x + CartXStep
+                    ' Clearing first keeps hits from piling up across cells; the loop condition reads
+                    ' only the last window's count.
                     ssetObjx.Clear()
                     ssetObjx.Select(SeldeVia.SelectionSetType.vicSelectionSetInsideWindow, p2, p3)
                     If ssetObjx.Count > 0 Then
+                        ' Every entity in one cell gets the same number, counted from 1 in scan order,
+                        ' plus the cell's lower-left corner.
                         xCartDataVals(1) = conta
                         xCartDataVals(2) = p2
 
@@ -609,59 +579,95 @@ L0:
                         contobjcolum = contobjcolum + 1
                     End If
 
-                    p2.x = p2.x + QFrontXStep
+                    p2.x = p2.x + CartXStep
 
                 Loop Until ssetObjx.Count = 0
-                p2.y = p2.y - QFrontYStep
+                p2.y = p2.y - CartYStep
             Loop Until contobjcolum = 0
-        End If
 
-        '*******ASSEGNO NUMERO AL BLOCCO DIAGRAMMA
-        If gt = 0 Then
-            p2.y = BlkYStart
-            p2.x = BlkXStart
-            p3.y = p2.y + BlkYStep
-            conta = 1
-            Do
-                p3.x = p2.x + BlkXStep
-                ssetObjx.Clear()
-                ssetObjx.Select(SeldeVia.SelectionSetType.vicSelectionSetInsideWindow, p2, p3)
-                If ssetObjx.Count > 0 Then
-                    xCartDataVals(1) = conta
-                    xCartDataVals(2) = p2
+            '*******ASSEGNO NUMERO AL QUAD FRONTL
+            If gt = 0 Then
+                p2.y = QFrontYStart
+                conta = 1
+                gt = -1
+                Do
+                    gt = gt + 1
+                    contobjcolum = 0
+                    p2.x = QFrontXStart
+                    p3.y = p2.y + QFrontYStep
+                    Do
+                        p3.x = p2.x + QFrontXStep
+                        ssetObjx.Clear()
+                        ssetObjx.Select(SeldeVia.SelectionSetType.vicSelectionSetInsideWindow, p2, p3)
+                        If ssetObjx.Count > 0 Then
+                            xCartDataVals(1) = conta
+                            xCartDataVals(2) = p2
 
-                    For ix = 1 To ssetObjx.Count
-                        add_entobj = ssetObjx.Item(ix)
-                        add_entobj.SetXData(xCartXDataVals, xCartDataVals, "EleCAE_ZALLANEX")
-                    Next
-                    conta = conta + 1
-                End If
+                            For ix = 1 To ssetObjx.Count
+                                add_entobj = ssetObjx.Item(ix)
+                                add_entobj.SetXData(xCartXDataVals, xCartDataVals, "EleCAE_ZALLANEX")
+                            Next
+                            conta = conta + 1
+                            contobjcolum = contobjcolum + 1
+                        End If
 
-                p2.x = p2.x + BlkXStep
+                        p2.x = p2.x + QFrontXStep
 
-            Loop Until ssetObjx.Count = 0
-        End If
-
-        ' Layers are indexed from 1. Every layer but CARTIGLIO, in any case, is frozen; layers
-        ' already frozen are also turned off.
-        For conta = 1 To ObjInt.Layers.Count
-            Dim lyr1 As SeldeVia.Layer
-            lyr1 = ObjInt.Layers.Item(conta)
-            If UCase(lyr1.Name) <> "CARTIGLIO" Then
-                If lyr1.Freeze = True Then lyr1.LayerOn = False
-                lyr1.Freeze = True
+                    Loop Until ssetObjx.Count = 0
+                    p2.y = p2.y - QFrontYStep
+                Loop Until contobjcolum = 0
             End If
-        Next
 
-        Dim cartiglio As SeldeVia.Layer
-        ' CARTIGLIO must exist; otherwise this raises an error, and Proces has no handler for it.
-        cartiglio = ObjInt.Layers.Item("CARTIGLIO")
-        ObjInt.ActiveLayer = cartiglio
+            '*******ASSEGNO NUMERO AL BLOCCO DIAGRAMMA
+            If gt = 0 Then
+                p2.y = BlkYStart
+                p2.x = BlkXStart
+                p3.y = p2.y + BlkYStep
+                conta = 1
+                Do
+                    p3.x = p2.x + BlkXStep
+                    ssetObjx.Clear()
+                    ssetObjx.Select(SeldeVia.SelectionSetType.vicSelectionSetInsideWindow, p2, p3)
+                    If ssetObjx.Count > 0 Then
+                        xCartDataVals(1) = conta
+                        xCartDataVals(2) = p2
 
-        '*********salvo file
-        ssetObjx = Nothing
-        ' INSUNITS 0 marks the drawing unitless. Close(True) saves the changes.
-        ObjInt.SetVariable("INSUNITS", 0)
+                        For ix = 1 To ssetObjx.Count
+                            add_entobj = ssetObjx.Item(ix)
+                            add_entobj.SetXData(xCartXDataVals, xCartDataVals, "EleCAE_ZALLANEX")
+                        Next
+                        conta = conta + 1
+                    End If
+
+                    p2.x = p2.x + BlkXStep
+
+                Loop Until ssetObjx.Count = 0
+            End If
+
+            Dim cartiglio As SeldeVia.Layer
+            ' CARTIGLIO must exist, and it is made current first, because the current layer cannot
+            ' be frozen.
+            cartiglio = ObjInt.Layers.Item("CARTIGLIO")
+            ObjInt.ActiveLayer = cartiglio
+            ' Layers are indexed from 1. Every layer but CARTIGLIO, in any case, is frozen; layers
+            ' already frozen are also turned off.
+            For conta = 1 To ObjInt.Layers.Count
+                Dim lyr1 As SeldeVia.Layer
+                lyr1 = ObjInt.Layers.Item(conta)
+                If UCase(lyr1.Name) <> "CARTIGLIO" Then
+                    If lyr1.Freeze = True Then lyr1.LayerOn = False
+                    lyr1.Freeze = True
+                End If
+            Next
+
+            '*********salvo file
+            ssetObjx = Nothing
+            ' INSUNITS 0 marks the drawing unitless. Close(True) saves the changes.
+            ObjInt.SetVariable("INSUNITS", 0)
+        Catch
+            ObjInt.Close(False)
+            Throw
+        End Try
         ObjInt.Close(True)
         ObjInt = Nothing
 

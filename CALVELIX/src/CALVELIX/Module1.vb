@@ -821,98 +821,129 @@ L0:
 
         '' apre il nuovo DWG
         doc1 = ObjIntellicad.Documents.Open(vecchionome & "-ElettraCAD.DWG")
+        Try
 
-        '' prepara la selezione degli attributi dei blocchi
-        selAtt = doc1.SelectionSets.Add("ATT_TAV")
-        ' Fills selAtt once with all block inserts that carry attributes. Each cell later filters
-        ' this set by position.
-        selAtt.Select(SeldeVia.SelectionSetType.vicSelectionSetAll, Nothing, Nothing, fType, fData)
+            '' prepara la selezione degli attributi dei blocchi
+            selAtt = doc1.SelectionSets.Add("ATT_TAV")
+            ' Fills selAtt once with all block inserts that carry attributes. Each cell later filters
+            ' this set by position.
+            selAtt.Select(SeldeVia.SelectionSetType.vicSelectionSetAll, Nothing, Nothing, fType, fData)
 
-        '' selezione generica
-        sel = doc1.SelectionSets.Add("selection")
+            '' selezione generica
+            sel = doc1.SelectionSets.Add("selection")
 
-        '' diagramma a blocchi
-        Cmin = ObjIntellicad.Library.CreatePoint
-        Cmax = ObjIntellicad.Library.CreatePoint
-        origin = ObjIntellicad.Library.CreatePoint()
-        fu = ObjIntellicad.Library.CreatePoint()
-        lu = ObjIntellicad.Library.CreatePoint()
-        origin.x = 0
-        origin.y = 0
-        origin.z = 0
-        fu.z = 0
-        lu.z = 0
-        ' The frame block is inserted into the active document, which is taken to be the one just
-        ' opened.
-        bi = ObjIntellicad.ActiveDocument.ModelSpace.InsertBlock(origin, clUT.Conver_BlocchiToCAD(INIPath & "\Blocchi\SchBetaCAD.DWG"))
-        bi.GetBoundingBox(Cmin, Cmax)
-        ' Moving the lower-left corner of the bounding box to the origin makes the INI coordinates
-        ' relative to the frame, whatever the block's own base point is.
-        bi.Move(Cmin, origin)
-        bi.GetBoundingBox(Cmin, Cmax)
-        ' After the explode, the frame's parts are separate entities, so crossing selections below
-        ' pick them up one by one.
-        bi.Explode()
-        ObjIntellicad.ActiveDocument.ActiveViewport.ZoomExtents()
+            '' diagramma a blocchi
+            Cmin = ObjIntellicad.Library.CreatePoint
+            Cmax = ObjIntellicad.Library.CreatePoint
+            origin = ObjIntellicad.Library.CreatePoint()
+            fu = ObjIntellicad.Library.CreatePoint()
+            lu = ObjIntellicad.Library.CreatePoint()
+            origin.x = 0
+            origin.y = 0
+            origin.z = 0
+            fu.z = 0
+            lu.z = 0
+            ' The frame block is inserted into the active document, which is taken to be the one just
+            ' opened.
+            bi = ObjIntellicad.ActiveDocument.ModelSpace.InsertBlock(origin, clUT.Conver_BlocchiToCAD(INIPath & "\Blocchi\SchBetaCAD.DWG"))
+            bi.GetBoundingBox(Cmin, Cmax)
+            ' Moving the lower-left corner of the bounding box to the origin makes the INI coordinates
+            ' relative to the frame, whatever the block's own base point is.
+            bi.Move(Cmin, origin)
+            bi.GetBoundingBox(Cmin, Cmax)
+            ' After the explode, the frame's parts are separate entities, so crossing selections below
+            ' pick them up one by one.
+            bi.Explode()
+            ObjIntellicad.ActiveDocument.ActiveViewport.ZoomExtents()
 
-        '' poi si considerano i coordinati in cui è posizionato il riquadro I,II,III
-        '' standard (solo scalata)
-        fu.y = y1
-        '' analisi delle righe 
-        k = 1
-        ' k numbers the cells 1, 2, 3… left to right, then top to bottom. a counts the row passes,
-        ' so it is still 0 at the end only when the first row held nothing.
-        a = -1
-        ' With the defaults, the first cell spans (-5,1645) to (445,1975) and the next one spans
-        ' (445,1645) to (895,1975). The next row starts at y = 1315.
-        Do
-            a = a + 1
-            b = 0
-            fu.x = x1
-            '' analisi delle colonne
-            lu.y = fu.y + Step_y1
-            ' A row ends at the first empty cell. Any content to the right of a gap is neither
-            ' numbered nor tagged.
-            Do
-                lu.x = fu.x + Step_x1
-                sel.Clear()
-                sel.Select(SeldeVia.SelectionSetType.vicSelectionSetCrossingWindow, fu, lu)
-                If sel.Count > 0 Then
-                    ' Every entity that touches the cell, even partly, gets the cell's number and
-                    ' its lower-left corner.
-                    xd(1) = k
-                    xd(2) = fu
-                    For i = 1 To sel.Count
-                        obj = sel.Item(i)
-                        obj.SetXData(xdt, xd, "EleCAE_ZALLANEX")
-                    Next
-                    '' grabbing degli attributi dei simboli posizionati nella zona in analisi
-                    setATT_TAVIntoRect(selAtt, fu, lu, xdt, xd)
-                    k = k + 1
-                    b = b + 1
-                End If
-                fu.x = fu.x + Step_x1
-            Loop While (sel.Count > 0)
-            ' Rows advance downward. The scan stops at the first row whose first cell is empty.
-            fu.y = fu.y - Step_y1
-        Loop While (b > 0)
-
-        ' The front-panel grid is scanned only when the standard grid found nothing. In that case
-        ' its numbering restarts at 1.
-        If (a = 0) Then
-            '' quadro frontale
-            fu.y = y3
+            '' poi si considerano i coordinati in cui è posizionato il riquadro I,II,III
+            '' standard (solo scalata)
+            fu.y = y1
             '' analisi delle righe 
             k = 1
+            ' k numbers the cells 1, 2, 3… left to right, then top to bottom. a counts the row passes,
+            ' so it is still 0 at the end only when the first row held nothing.
             a = -1
+            ' With the defaults, the first cell spans (-5,1645) to (445,1975) and the next one spans
+            ' (445,1645) to (895,1975). The next row starts at y = 1315.
             Do
                 a = a + 1
                 b = 0
-                fu.x = x3
+                fu.x = x1
                 '' analisi delle colonne
-                lu.y = fu.y + Step_y3
+                lu.y = fu.y + Step_y1
+                ' A row ends at the first empty cell. Any content to the right of a gap is neither
+                ' numbered nor tagged.
                 Do
-                    lu.x = fu.x + Step_x3
+                    lu.x = fu.x + Step_x1
+                    sel.Clear()
+                    sel.Select(SeldeVia.SelectionSetType.vicSelectionSetCrossingWindow, fu, lu)
+                    If sel.Count > 0 Then
+                        ' Every entity that touches the cell, even partly, gets the cell's number and
+                        ' its lower-left corner.
+                        xd(1) = k
+                        xd(2) = fu
+                        For i = 1 To sel.Count
+                            obj = sel.Item(i)
+                            obj.SetXData(xdt, xd, "EleCAE_ZALLANEX")
+                        Next
+                        '' grabbing degli attributi dei simboli posizionati nella zona in analisi
+                        setATT_TAVIntoRect(selAtt, fu, lu, xdt, xd)
+                        k = k + 1
+                        b = b + 1
+                    End If
+                    fu.x = fu.x + Step_x1
+                Loop While (sel.Count > 0)
+                ' Rows advance downward. The scan stops at the first row whose first cell is empty.
+                fu.y = fu.y - Step_y1
+            Loop While (b > 0)
+
+            ' The front-panel grid is scanned only when the standard grid found nothing. In that case
+            ' its numbering restarts at 1.
+            If (a = 0) Then
+                '' quadro frontale
+                fu.y = y3
+                '' analisi delle righe 
+                k = 1
+                a = -1
+                Do
+                    a = a + 1
+                    b = 0
+                    fu.x = x3
+                    '' analisi delle colonne
+                    lu.y = fu.y + Step_y3
+                    Do
+                        lu.x = fu.x + Step_x3
+                        sel.Clear()
+                        sel.Select(SeldeVia.SelectionSetType.vicSelectionSetCrossingWindow, fu, lu)
+                        If sel.Count > 0 Then
+                            xd(1) = k
+                            xd(2) = fu
+                            For i = 1 To sel.Count
+                                obj = sel.Item(i)
+                                obj.SetXData(xdt, xd, "EleCAE_ZALLANEX")
+                            Next
+                            '' grabbing degli attributi dei simboli posizionati nella zona in analisi                                
+                            setATT_TAVIntoRect(selAtt, fu, lu, xdt, xd)
+                            k = k + 1
+                            b = b + 1
+                        End If
+                        fu.x = fu.x + Step_x3
+                    Loop While (sel.Count > 0)
+                    fu.y = fu.y - Step_y3
+                Loop While (b > 0)
+            End If
+
+            ' The block-diagram area is tried only when neither grid above found content. It scans a
+            ' single row of cells.
+            If (a = 0) Then
+                fu.y = y2
+                fu.x = x2
+                lu.y = fu.y + Step_y2
+                '' block diagram
+                k = 1
+                Do
+                    lu.x = fu.x + Step_x2
                     sel.Clear()
                     sel.Select(SeldeVia.SelectionSetType.vicSelectionSetCrossingWindow, fu, lu)
                     If sel.Count > 0 Then
@@ -922,62 +953,37 @@ L0:
                             obj = sel.Item(i)
                             obj.SetXData(xdt, xd, "EleCAE_ZALLANEX")
                         Next
-                        '' grabbing degli attributi dei simboli posizionati nella zona in analisi                                
+                        '' grabbing degli attributi dei simboli posizionati nella zona in analisi
                         setATT_TAVIntoRect(selAtt, fu, lu, xdt, xd)
                         k = k + 1
-                        b = b + 1
                     End If
-                    fu.x = fu.x + Step_x3
+                    fu.x = fu.x + Step_x2
                 Loop While (sel.Count > 0)
-                fu.y = fu.y - Step_y3
-            Loop While (b > 0)
-        End If
-
-        ' The block-diagram area is tried only when neither grid above found content. It scans a
-        ' single row of cells.
-        If (a = 0) Then
-            fu.y = y2
-            fu.x = x2
-            lu.y = fu.y + Step_y2
-            '' block diagram
-            k = 1
-            Do
-                lu.x = fu.x + Step_x2
-                sel.Clear()
-                sel.Select(SeldeVia.SelectionSetType.vicSelectionSetCrossingWindow, fu, lu)
-                If sel.Count > 0 Then
-                    xd(1) = k
-                    xd(2) = fu
-                    For i = 1 To sel.Count
-                        obj = sel.Item(i)
-                        obj.SetXData(xdt, xd, "EleCAE_ZALLANEX")
-                    Next
-                    '' grabbing degli attributi dei simboli posizionati nella zona in analisi
-                    setATT_TAVIntoRect(selAtt, fu, lu, xdt, xd)
-                    k = k + 1
-                End If
-                fu.x = fu.x + Step_x2
-            Loop While (sel.Count > 0)
-        End If
-
-        '' impostazione della visibilita dei layers
-        For k = 1 To doc1.Layers.Count
-            layer1 = doc1.Layers.Item(k)
-            ' Every layer except CARTIGLIO ends up frozen.
-            If UCase(layer1.Name) <> "CARTIGLIO" Then
-                If layer1.Freeze Then
-                    ' A layer that was already frozen before this loop is also switched off.
-                    layer1.LayerOn = False
-                End If
-                layer1.Freeze = True
             End If
-        Next k
-        ' The drawing must contain a layer named CARTIGLIO, because it becomes the active layer.
-        layer1 = doc1.Layers.Item("CARTIGLIO")
-        doc1.ActiveLayer = layer1
-        sel = Nothing
-        ' INSUNITS 0 marks the drawing as unitless.
-        doc1.SetVariable("INSUNITS", 0)
+
+            ' The drawing must contain a layer named CARTIGLIO. It becomes the active layer first,
+            ' because the current layer cannot be frozen.
+            layer1 = doc1.Layers.Item("CARTIGLIO")
+            doc1.ActiveLayer = layer1
+            '' impostazione della visibilita dei layers
+            For k = 1 To doc1.Layers.Count
+                layer1 = doc1.Layers.Item(k)
+                ' Every layer except CARTIGLIO ends up frozen.
+                If UCase(layer1.Name) <> "CARTIGLIO" Then
+                    If layer1.Freeze Then
+                        ' A layer that was already frozen before this loop is also switched off.
+                        layer1.LayerOn = False
+                    End If
+                    layer1.Freeze = True
+                End If
+            Next k
+            sel = Nothing
+            ' INSUNITS 0 marks the drawing as unitless.
+            doc1.SetVariable("INSUNITS", 0)
+        Catch
+            doc1.Close(False)
+            Throw
+        End Try
         ' Closing with True saves the changes into the copy.
         doc1.Close(True)
         doc1 = Nothing

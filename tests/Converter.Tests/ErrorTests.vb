@@ -20,6 +20,8 @@ Public Class ErrorTests
         Assert.Equal({missing, missing, errors, errors}, shown)
         Assert.Equal({"Manca blocco " & block & " rielaborare file:" & Export & "\board.bt",
                       "Manca blocco " & block & " rielaborare file:" & Export & "\line.mt"}, File.ReadAllLines(Path.Combine(Destination, "ErrorLog.txt")))
+        ' The files to convert again are kept.
+        Assert.Equal({"board.bt", "line.mt"}, Directory.GetFiles(Export).Select(AddressOf Path.GetFileName).OrderBy(Function(name) name))
         ' What was drawn before the missing block is saved.
         Assert.Empty(Inserts("board.DWG").Where(Function(b) Not b.StartsWith("att_")))
         Assert.Equal("frame 90 280", Inserts("frame.DWG")(0))

@@ -609,8 +609,9 @@ Friend Class FRM_centralini
     End Function
 
     ''' <summary>
-    ''' The input file nomef is deleted after the save, and a failed deletion is ignored. Any error
-    ''' after L0 is armed marks CAD as inactive, and Premoelabora uses that to cancel.
+    ''' The input file nomef is deleted after the save of a run that was not interrupted, and a
+    ''' failed deletion is ignored. Any error after L0 is armed marks CAD as inactive, and
+    ''' Premoelabora uses that to cancel.
     ''' </summary>
     Public Sub Salvafile_centr()
         If NomefileSALVA <> "" Then
@@ -621,7 +622,7 @@ Friend Class FRM_centralini
             Dim esiste As Boolean
             'This function will tell you if a particular file exists
             esiste = My.Computer.FileSystem.FileExists(nomef)
-            If esiste = True Then
+            If esiste = True And Interrompi = 0 Then
                 On Error Resume Next
                 Kill(nomef)
             End If

@@ -908,7 +908,7 @@ Partial Friend Class Frm_BT
             ObjIntellicad.ActiveDocument.SaveAs(NomefileSALVA, VERSIONE)
             Dim Elim As Boolean
             Elim = My.Computer.FileSystem.FileExists(nomef)
-            If Elim = True Then
+            If Elim = True And Interrompi = 0 Then
                 On Error Resume Next
                 Kill(nomef)
             End If

@@ -612,9 +612,9 @@ Friend Class Frm_mod
 
 
 	''' <summary>
-	''' After a named save the input file nomef is deleted. Execution reaches ErrorConv only after
-	''' an error, and INTELLICAD_ATTIVO then ends False. Premoelabora
-	''' reads that flag after an interrupted run.
+	''' After a named save of a run that was not interrupted, the input file nomef is deleted.
+	''' Execution reaches ErrorConv only after an error, and INTELLICAD_ATTIVO then ends False.
+	''' Premoelabora reads that flag after an interrupted run.
 	''' </summary>
 	Public Sub Salvafile1()
 
@@ -623,7 +623,7 @@ Friend Class Frm_mod
 			ObjIntellicad.ActiveDocument.SaveAs(NomefileSALVA, VERSIONE)
 			Dim Condizione1 As Boolean
 			Condizione1 = My.Computer.FileSystem.FileExists(nomef)
-			If Condizione1 Then
+			If Condizione1 And Interrompi = 0 Then
 				On Error Resume Next
 				Kill(nomef)
 			End If

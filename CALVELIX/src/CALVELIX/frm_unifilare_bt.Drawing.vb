@@ -74,6 +74,8 @@ Partial Class frm_unifilare_bt
         End If
 errore:
         INTELLICAD_ATTIVO = False
+        erroririscontrati = 1
+        scrivologerrrorielab("Errore generico rielaborare file:" & nomef)
     End Sub
 
     Public Sub Bloccoesistente(ByRef BlkName As String)

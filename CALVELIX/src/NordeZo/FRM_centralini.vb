@@ -859,23 +859,26 @@ L0:
 
             'prende dimensioni modulari 
             xxfile = New System.IO.StreamReader(nomef, System.Text.Encoding.UTF8)
-            Do
-                lineainput = xxfile.ReadLine
-                If lineainput Is Nothing Then Exit Do
+            Try
+                Do
+                    lineainput = xxfile.ReadLine
+                    If lineainput Is Nothing Then Exit Do
 
-                ' The first "..endpln" is counted before the test, so that line itself is passed
-                ' to PLNT_centralini. Lines after a second "..endpln" are ignored.
-                If lineainput = "..endpln" Then Flagfine = Flagfine + 1
-                If Flagfine = 0 Then
-                    Call PRJD_centralini(lineainput)
+                    ' The first "..endpln" is counted before the test, so that line itself is passed
+                    ' to PLNT_centralini. Lines after a second "..endpln" are ignored.
+                    If lineainput = "..endpln" Then Flagfine = Flagfine + 1
+                    If Flagfine = 0 Then
+                        Call PRJD_centralini(lineainput)
 
-                Else
-                    If Flagfine = 1 Then
-                        Call PLNT_centralini(lineainput)
+                    Else
+                        If Flagfine = 1 Then
+                            Call PLNT_centralini(lineainput)
+                        End If
                     End If
-                End If
-            Loop
-            xxfile.Close()
+                Loop
+            Finally
+                xxfile.Close()
+            End Try
 
             ' A trailing CHANGE_FORATURA is dropped so that no move follows the last module.
             If List1.Items.Count > 0 AndAlso List1.Items(List1.Items.Count - 1) = "CHANGE_FORATURA" Then List1.Items.RemoveAt(List1.Items.Count - 1)

@@ -459,19 +459,22 @@ L0:
         Noh = 0
         Dim valore As String
         xxfile = New System.IO.StreamReader(nomef, System.Text.Encoding.UTF8)
-        While True
-            valore = xxfile.ReadLine()
-            If valore Is Nothing Then
-                Exit While
-            End If
-            ' The first "..endpln" line splits the file. Lines before it fill the project
-            ' attributes. Lines after it, the marker included, describe the layout. Everything
-            ' after a second marker is ignored.
-            If valore = "..endpln" Then N_tav = N_tav + 1
-            If N_tav = 0 Then PRJD_mt(valore)
-            If N_tav = 1 Then PLNT_mt(valore)
-        End While
-        xxfile.Close()
+        Try
+            While True
+                valore = xxfile.ReadLine()
+                If valore Is Nothing Then
+                    Exit While
+                End If
+                ' The first "..endpln" line splits the file. Lines before it fill the project
+                ' attributes. Lines after it, the marker included, describe the layout. Everything
+                ' after a second marker is ignored.
+                If valore = "..endpln" Then N_tav = N_tav + 1
+                If N_tav = 0 Then PRJD_mt(valore)
+                If N_tav = 1 Then PLNT_mt(valore)
+            End While
+        Finally
+            xxfile.Close()
+        End Try
         X0mt = 75
         Y0mt = 105
         Text = Text & " file: " & nomef1

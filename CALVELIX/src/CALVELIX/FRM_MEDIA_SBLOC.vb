@@ -24,9 +24,9 @@ Friend Class FRM_MEDIA_SBLOC
 
         ' Each test is a substring match that ignores case under Option Compare Text, and every
         ' test runs. One line can therefore add several entries: RIF_PROGETTO= also matches
-        ' PROGETTO=, and the CLIENTE= and NOME_PROGETTO= tests appear twice. The value is
-        ' everything after the first '='. Entries with the same tag are written to the title block
-        ' in list order, so the last one wins.
+        ' PROGETTO=, and the CLIENTE= test appears twice. The value is everything after the first
+        ' '='. Entries with the same tag are written to the title block in list order, so the last
+        ' one wins.
         If InStr(LineaInput, "NOME_PROGETTO=") <> 0 Then list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|IMPIANTO")
         If InStr(LineaInput, "RIF_PROGETTO=") <> 0 Then list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|PROGETTO")
         If InStr(LineaInput, "CLIENTE=") <> 0 Then list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|CLIENTE1")
@@ -43,7 +43,6 @@ Friend Class FRM_MEDIA_SBLOC
         If InStr(LineaInput, "COMMESSA3=") <> 0 Then list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|COMMESSA3")
         If InStr(LineaInput, "CLIENTE=") <> 0 Then list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|CLIENTE1")
         If InStr(LineaInput, "CLIENTE2=") <> 0 Then list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|CLIENTE2")
-        If InStr(LineaInput, "NOME_PROGETTO=") <> 0 Then list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|IMPIANTO")
         If InStr(LineaInput, "NOME_PROGETTO2=") <> 0 Then list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|IMPIANTO2")
         If InStr(LineaInput, "IMPIANTO_MONTE=") <> 0 Then list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|Q_IMP_MONTE1")
         If InStr(LineaInput, "IMPIANTO_MONTE2=") <> 0 Then list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|Q_IMP_MONTE2")

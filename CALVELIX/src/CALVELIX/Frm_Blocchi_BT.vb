@@ -37,7 +37,7 @@ Friend Class Frm_blocchi_BT
     Public Sub PRJD1(ByRef LineaInput As String)
 
         ' Keys are matched anywhere in the line and case-insensitively, and every test runs. So
-        ' one line can add several entries; for example "NOME_PROGETTO=x" adds two IMPIANTO
+        ' one line can add several entries; for example "RIF_PROGETTO=x" adds two PROGETTO
         ' entries. The value is everything after the first "=" and must not contain "|", which
         ' later separates value from tag.
         If InStr(LineaInput, "NOME_PROGETTO=", CompareMethod.Text) <> 0 Then
@@ -98,10 +98,6 @@ Friend Class Frm_blocchi_BT
 
         If InStr(LineaInput, "CLIENTE2=", CompareMethod.Text) <> 0 Then
             list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=", CompareMethod.Text) + 1) & "|" & "CLIENTE2")
-        End If
-
-        If InStr(LineaInput, "NOME_PROGETTO=", CompareMethod.Text) <> 0 Then
-            list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=", CompareMethod.Text) + 1) & "|" & "IMPIANTO")
         End If
 
         If InStr(LineaInput, "NOME_PROGETTO2=", CompareMethod.Text) <> 0 Then

@@ -30,9 +30,7 @@ On Error GoTo erroreelenco
         If InStr(LineaInput, "DATA_CREAZIONE=") <> 0 Then Me.list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|" & "DATA")
         If InStr(LineaInput, "CLIENTE=") <> 0 Then Me.list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|" & "CLIENTE1")
         If InStr(LineaInput, "CLIENTE2=") <> 0 Then Me.list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|" & "CLIENTE2")
-        ' This repeats the NOME_PROGETTO test above, so such a line adds two IMPIANTO entries.
-        ' REVISIONE likewise adds both REVISIONE and REV.
-        If InStr(LineaInput, "NOME_PROGETTO=") <> 0 Then Me.list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|" & "IMPIANTO")
+        ' A REVISIONE line adds both REVISIONE and REV.
         If InStr(LineaInput, "ARCHIVIO=") <> 0 Then Me.list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|" & "ARCHIVIO")
         If InStr(LineaInput, "DISEGNATORE=") <> 0 Then Me.list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|" & "DISEGNATORE")
         If InStr(LineaInput, "REVISIONE=") <> 0 Then Me.list.Items.Add(Mid(LineaInput, InStr(LineaInput, "=") + 1) & "|" & "REVISIONE")

@@ -116,11 +116,11 @@ Partial Class frm_unifilare_bt
                 Dim tst13 As String = (List3.Items.Item(i))
                 Posizione_Pipe = InStr(tst13, "|")
                 If Posizione_Pipe <> 0 Then
-                    ' Splits "A|B" at the first pipe into "A" and "B". Any further pipes stay in
-                    ' the second part.
-                    Etichetta = tst13.Substring(0, Posizione_Pipe - 1)
-                    valore = tst13.Substring(Posizione_Pipe)
-                    ImpostaAttributi(Etichetta, valore, Module1.blockRefObj, 1)
+                    ' Splits "value|TAG" at the first pipe into the value and the tag. Any further
+                    ' pipes stay in the tag.
+                    valore = tst13.Substring(0, Posizione_Pipe - 1)
+                    Etichetta = tst13.Substring(Posizione_Pipe)
+                    ImpostaAttributi(valore, Etichetta, Module1.blockRefObj, 1)
                 Else
                     If InStr(tst13, ".END ", CompareMethod.Text) <> 0 Then
                         flag2 = False

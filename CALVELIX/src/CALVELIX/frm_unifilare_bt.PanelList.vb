@@ -391,7 +391,6 @@ Partial Class frm_unifilare_bt
                     ' A fourth nesting level stops the whole run when enable_error_for_level_4 is
                     ' set.
                     If Montante = 4 Then
-                        utility.GetResourceString("UnsupportedColumns")
                         Interrompi = 1
                         erroririscontrati = 1
                         scrivologerrrorielab("Errore generico rielaborare file:" & nomef & " presenti 4 livelli")

@@ -579,7 +579,6 @@ Partial Class frm_unifilare_bt
             End Try
         End If
         If Interrompi = 1 Then
-            objutility.GetResourceString("ErrorInFile", New String() {nomef1})
             ' On interruption the partial work is saved and the flag reset. Without an active CAD
             ' session, the cleanup below is skipped.
             Salvafile()

@@ -22,7 +22,6 @@ Friend Class Frm_mod
 	Dim numerorigaMod As Integer = 0
 	Dim rigaCorrenteMod As Integer = 0
 	Dim colonnaCorrenteMod As Integer = 0
-	Dim Stringa_completa As String = ""
 	Dim Nomeblocco As Integer = 0
 
 	Private memorizzareX As Integer = 0
@@ -173,7 +172,6 @@ Friend Class Frm_mod
 				For Indice = 1 To Righe_file
 					If UCase(FILE_emf_dwg(Indice, 0)) = EMFA Then
 						If Nomeblocco = 0 Then
-							Stringa_completa = "dwX=" & FILE_emf_dwg(Indice, 1)
 							If InStr(Trim(FILE_emf_dwg(Indice, 1)), "$") <> 0 Then
 								List1.Items.Add(CARPENTERIA & "%" & BLOCCOMOD & "$" & "dwX=" & Mid(Trim(FILE_emf_dwg(Indice, 1)), 1, InStr(Trim(FILE_emf_dwg(Indice, 1)), "$") - 1))
 								List1.Items.Add(CARPENTERIA & "%" & BLOCCOMOD & "$passi=" & Mid(Trim(FILE_emf_dwg(Indice, 1)), InStr(Trim(FILE_emf_dwg(Indice, 1)), "$") + 1))

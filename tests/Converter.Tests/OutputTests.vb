@@ -55,6 +55,15 @@ Public Class OutputTests
         Assert.True(form.RadioPdf2.Checked)
         Convert(form)
         Assert.DoesNotContain("0 0 1 rg", OutputTests.Pages(Path.Combine(Destination, "board.pdf"))(0))
+
+        ' The PDF mode, whose box is checked for its user, and back: the build makes no PDF.
+        File.Delete(Path.Combine(Destination, "board.pdf"))
+        WriteExport("board.bt", BtFile)
+        form = Restart()
+        Click(form.LinkLabel2)
+        Click(form.LinkLabel1)
+        Convert(form)
+        Assert.False(File.Exists(Path.Combine(Destination, "board.pdf")))
     End Sub
 
     <Fact>

@@ -780,8 +780,8 @@ Partial Public Class FrmInizio
     End Sub
 
     ''' <summary>
-    ''' Checking selects RadioPdf2 as the default. The three lines after the If then clear the other
-    ''' options in both cases.
+    ''' Checking selects RadioPdf2 as the default, and clearing unchecks it. The three lines after the
+    ''' If then clear the other options in both cases.
     ''' </summary>
     Private Sub CheckBoxPDF_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBoxPDF.CheckedChanged
         If CheckBoxPDF.Checked Then
@@ -795,7 +795,7 @@ Partial Public Class FrmInizio
             RadioPdf1.Enabled = False
             RadioPdf2.Enabled = False
             RadioPdf3.Enabled = False
-            RadioPdf1.Checked = False
+            RadioPdf2.Checked = False
         End If
         RadioPdf.Checked = False
         RadioPdf1.Checked = False

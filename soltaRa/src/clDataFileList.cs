@@ -41,8 +41,13 @@ namespace soltaRa
                         // Only opened dwg names get the folder prefix, so lookups for them must
                         // pass the full lower-cased path.
                         nome = additionalFolder.ToLower() + "\\" + nome;
-                        objcad.Documents.Open(additionalFolder + "\\" + lst.Items[i].ToString().Trim());
-                        fileType = (SheetManagerType)(int)objcad.ActiveDocument.GetVariable("USERI5");
+                        // A drawing that can't be read keeps the Null type; its conversion reports it.
+                        try
+                        {
+                            objcad.Documents.Open(additionalFolder + "\\" + lst.Items[i].ToString().Trim());
+                            fileType = (SheetManagerType)(int)objcad.ActiveDocument.GetVariable("USERI5");
+                        }
+                        catch { }
                         // Closing all documents after the read leaves no drawing active.
                         objcad.Documents.CloseAll();
                     }

@@ -306,7 +306,6 @@ namespace soltaRa
                 foreach (string s in dwgsList)
                 {
                     app = new SeldeVia.Application();
-                    app.Documents.Open(s);
                     pdfOut = outputFolder + "\\" + Path.GetFileNameWithoutExtension(s) + ".pdf";
 
                     progress.setLabel(s);
@@ -314,9 +313,10 @@ namespace soltaRa
                     progress.Refresh();
                     np++;
 
-                    SeldeVia.SelectionSet blocks = getBlocks(app);
                     try
                     {
+                        app.Documents.Open(s);
+                        SeldeVia.SelectionSet blocks = getBlocks(app);
                         // The order matters: sheets are checked before layers are frozen, and
                         // frozen entities are removed just before plotting, so hidden language
                         // layers and the crosshair do not print.

@@ -119,5 +119,16 @@ Public Class OutputTests
         Assert.Contains("(MT1) Tj", pages(0))
         Assert.Contains("(Q1) Tj", pages(2))
         Assert.Contains("0 0 1 rg", pages(2))
+
+        ' A drawing that can't be read is reported, and the others still get their PDF.
+        File.Delete(Path.Combine(Destination, "board.pdf"))
+        File.WriteAllText(Path.Combine(Destination, "bad.DWG"), "not a drawing")
+        form = Restart()
+        Click(form.LinkLabel2)
+        For i = 0 To form.ListBoxDwgs.Items.Count - 1
+            form.ListBoxDwgs.SetSelected(i, True)
+        Next
+        Assert.Contains("bad.DWG", Assert.Single(WithDialogs(Sub() form.CmdPCP1.PerformClick())))
+        Assert.True(File.Exists(Path.Combine(Destination, "board.pdf")))
     End Sub
 End Class

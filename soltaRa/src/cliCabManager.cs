@@ -2,6 +2,7 @@ using System;
 using System.IO;
 using System.Xml;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Runtime.InteropServices;
 using System.Text;
 using SeldeVia;
@@ -112,8 +113,8 @@ namespace soltaRa
         }
 
         /// <summary>
-        /// Every block needs all six keys. double.Parse follows the current culture, so an empty or
-        /// missing value, or a decimal separator that does not match the culture, throws
+        /// Every block needs all six keys. Commas are turned into dots and parsed with the invariant
+        /// culture, so "12,5" and "12.5" both read as 12.5; an empty or missing value throws
         /// FormatException.
         /// </summary>
         private void loadBlocksData(string filename)
@@ -122,12 +123,12 @@ namespace soltaRa
             m_blocksData.Clear();
             double w, h, dx, dy, dox, doy;
             foreach (string blk in blocks){
-                w = double.Parse(ReadIniValue(filename, "width", blk));
-                h = double.Parse(ReadIniValue(filename, "height", blk));
-                dx = double.Parse(ReadIniValue(filename, "dispx", blk));
-                dy = double.Parse(ReadIniValue(filename, "dispy", blk));
-                dox = double.Parse(ReadIniValue(filename, "dispoutx", blk));
-                doy = double.Parse(ReadIniValue(filename, "dispouty", blk));
+                w = double.Parse(ReadIniValue(filename, "width", blk).Replace(',', '.'), CultureInfo.InvariantCulture);
+                h = double.Parse(ReadIniValue(filename, "height", blk).Replace(',', '.'), CultureInfo.InvariantCulture);
+                dx = double.Parse(ReadIniValue(filename, "dispx", blk).Replace(',', '.'), CultureInfo.InvariantCulture);
+                dy = double.Parse(ReadIniValue(filename, "dispy", blk).Replace(',', '.'), CultureInfo.InvariantCulture);
+                dox = double.Parse(ReadIniValue(filename, "dispoutx", blk).Replace(',', '.'), CultureInfo.InvariantCulture);
+                doy = double.Parse(ReadIniValue(filename, "dispouty", blk).Replace(',', '.'), CultureInfo.InvariantCulture);
                 m_blocksData.Add(blk, new blockData(w,h,dx,dy,dox,doy));
             }
         }

@@ -127,11 +127,20 @@ Public Class GeneratorTests
                     ".WORKSPACE W1", "NUMERO_POSTAZIONI=4", "NUMERO_PRESE_RJ45=8", "NUMERO_DISPOSITIVI=2", ".END WORKSPACE", ".END RACK", ".END CENTROSTELLA")
         Dim form = StartWithPdfs()
         form.ComboLanguage.SelectedIndex = 1
-
-        Assert.Empty(Convert(form))
+        ' A step of the block sizes written with a dot, on a machine whose decimals are commas.
+        Dim sizes = File.ReadAllText(Path.Combine(Program, "icab.ini"))
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        File.WriteAllText(Path.Combine(Program, "icab.ini"), sizes.Replace("dispx=60", "dispx=60.5"))
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("it-IT")
+        Try
+            Assert.Empty(Convert(form))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            File.WriteAllText(Path.Combine(Program, "icab.ini"), sizes)
+        End Try
 
         Assert.Equal({"icabcentrostella 0 0 DESC1=Centro DESC2= DESC3= DIST=42 TYPE=A HLP=600x800", "iCabrack 0 0 DESC1=Rack 1 DESC2= DESC3= DIST=24 TYPE=B HLP=600x600",
-                      "iCabworkspace 60 50 N1=4 N2=8 N3=2"}, Inserts("rete.DWG"))
+                      "iCabworkspace 60.5 50 N1=4 N2=8 N3=2"}, Inserts("rete.DWG"))
         Assert.Contains("VAR USERI5 21", Lines("rete.DWG"))
         Assert.Contains("LAYER LINGUA_IT FROZEN", Lines("rete.DWG"))
         Assert.Contains("LAYER LINGUA_EN", Lines("rete.DWG"))

@@ -333,8 +333,8 @@ namespace soltaRa
             {
                 line = sr.ReadLine();
 
-                // A line starting ".PRJD" opens the project section and a line longer than five
-                // characters starting ".PLNT" closes it. In between, every "NAME=value" line fills
+                // A line starting ".PRJD" opens the project section and a line starting ".PLNT"
+                // closes it. In between, every "NAME=value" line fills
                 // a project field, split at the first '=', so values may contain '='. Unknown
                 // names are ignored.
                 if (line.Length > 4 && line.Substring(0, 5) == ".PRJD")

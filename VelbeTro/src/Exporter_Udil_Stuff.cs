@@ -69,7 +69,7 @@ public class TVar
     public string name;
     public string value;
 
-    private TVar() { type = UdilValType.VT_C; name = value = ""; }
+    private TVar() { type = UdilValType.VT_UNDEFINED; name = value = ""; }
     public TVar(TVar src) { type = src.type; name = src.name; value = src.value; }
     public TVar(UdilValType typ, string nam, string val) { type = typ; name = nam; value = val; }
 
@@ -134,7 +134,7 @@ public class TVar
 
 
     /// <summary>
-    /// Any tag other than NUM, FLOAT or STRING, including null, maps to VT_C.
+    /// Any tag other than NUM, FLOAT or STRING, including null, maps to VT_UNDEFINED.
     /// </summary>
     public static UdilValType Str2Typ(string t)
     {
@@ -142,7 +142,7 @@ public class TVar
         if (t == "FLOAT") { return UdilValType.VT_FLOAT; }
         if (t == "STRING") { return UdilValType.VT_STRING; }
 
-        return UdilValType.VT_C;
+        return UdilValType.VT_UNDEFINED;
     }
 
 }

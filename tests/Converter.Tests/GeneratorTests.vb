@@ -128,15 +128,16 @@ Public Class GeneratorTests
         Dim form = StartWithPdfs()
         form.ComboLanguage.SelectedIndex = 1
         ' A step of the block sizes written with a dot, on a machine whose decimals are commas.
-        Dim sizes = File.ReadAllText(Path.Combine(Program, "icab.ini"))
+        Dim ini = Path.Combine(Program, "icab.ini")
+        Dim sizes = File.ReadAllText(ini)
         Dim culture = Threading.Thread.CurrentThread.CurrentCulture
-        File.WriteAllText(Path.Combine(Program, "icab.ini"), sizes.Replace("dispx=60", "dispx=60.5"))
+        File.WriteAllText(ini, sizes.Replace("dispx=60", "dispx=60.5"))
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("it-IT")
         Try
             Assert.Empty(Convert(form))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = culture
-            File.WriteAllText(Path.Combine(Program, "icab.ini"), sizes)
+            File.WriteAllText(ini, sizes)
         End Try
 
         Assert.Equal({"icabcentrostella 0 0 DESC1=Centro DESC2= DESC3= DIST=42 TYPE=A HLP=600x800", "iCabrack 0 0 DESC1=Rack 1 DESC2= DESC3= DIST=24 TYPE=B HLP=600x600",

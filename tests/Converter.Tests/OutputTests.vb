@@ -121,7 +121,6 @@ Public Class OutputTests
         Assert.Contains("0 0 1 rg", pages(2))
 
         ' A drawing that can't be read is reported, and the others still get their PDF.
-        File.Delete(Path.Combine(Destination, "board.pdf"))
         File.WriteAllText(Path.Combine(Destination, "bad.DWG"), "not a drawing")
         form = Restart()
         Click(form.LinkLabel2)
